@@ -235,6 +235,7 @@ Public Class FingerSetup
         RES_OPEN_SAVE_FILE_FAILED = 1
         RES_WRITE_FILE_ERROR = 2
         RES_CLOSE_SAVE_FILE_ERROR = 3
+        RES_SAVE_FILE_EXISTS = 4
     End Enum
 
     ''' <summary>

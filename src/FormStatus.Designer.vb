@@ -83,7 +83,6 @@ Partial Class FormStatus
       '
       Me.AxMSFlexGrid1.Location = New System.Drawing.Point(122, 12)
       Me.AxMSFlexGrid1.Name = "AxMSFlexGrid1"
-      Me.AxMSFlexGrid1.OcxState = CType(resources.GetObject("AxMSFlexGrid1.OcxState"), System.Windows.Forms.AxHost.State)
       Me.AxMSFlexGrid1.Size = New System.Drawing.Size(630, 276)
       Me.AxMSFlexGrid1.TabIndex = 0
       '

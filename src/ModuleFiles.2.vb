@@ -414,6 +414,7 @@ Public Function McrDecodeWorkingFileLine(ByRef StrArg As String, ByVal b_skip_di
         ' Date is taken from indices 14-21 as dd/mm/yy. Positions 2 and 5 are then forced to
         ' slashes whatever the line held there.
         CopyPartOfStringToArray(CurrentTransact.StrDate, StrArg, 14, 0, 8)
+        CurrentTransact.StrDateLen = 8
 
     End If
     CurrentTransact.StrDate(2) = AscW("/"c)
@@ -608,24 +609,24 @@ Public Sub StrToDateTimeDef(ByRef res1 As String, ByVal arg_str As String, ByVal
 End Sub
 
 ''' <summary>
-''' Compares field pairs in order of weight: year at position 7, month at 4, day at 1, then
-''' positions 10, 13 and 16. It returns at the first difference, so a later year wins whatever the
-''' rest of the string holds.
+''' Compares two ddmmyyHHMMSS stamps field by field in order of weight: year at position 5, month
+''' at 3, day at 1, then positions 7, 9 and 11. It returns at the first difference, so a later year
+''' wins whatever the rest of the string holds.
 ''' </summary>
 Public Function CompareDateTime(ByVal sys_time1 As String, ByVal sys_time2 As String) As TDateCompareResult
     WriteToLogFile1("entered CompareDateTime")
-    If (CInt(GetNumberic(Mid(sys_time1, 7, 2))) < CInt(GetNumberic(Mid(sys_time2, 7, 2)))) Then
+    If (CInt(GetNumberic(Mid(sys_time1, 5, 2))) < CInt(GetNumberic(Mid(sys_time2, 5, 2)))) Then
         CompareDateTime = TDateCompareResult.LessThanValue
         Exit Function
-    ElseIf (CInt(GetNumberic(Mid(sys_time1, 7, 2))) > CInt(GetNumberic(Mid(sys_time2, 7, 2)))) Then 
+    ElseIf (CInt(GetNumberic(Mid(sys_time1, 5, 2))) > CInt(GetNumberic(Mid(sys_time2, 5, 2)))) Then 
         CompareDateTime = TDateCompareResult.GreaterThanValue
         Exit Function
     End If
 
-    If (CInt(GetNumberic(Mid(sys_time1, 4, 2))) < CInt(GetNumberic(Mid(sys_time2, 4, 2)))) Then
+    If (CInt(GetNumberic(Mid(sys_time1, 3, 2))) < CInt(GetNumberic(Mid(sys_time2, 3, 2)))) Then
         CompareDateTime = TDateCompareResult.LessThanValue
         Exit Function
-    ElseIf (CInt(GetNumberic(Mid(sys_time1, 4, 2))) > CInt(GetNumberic(Mid(sys_time2, 4, 2)))) Then 
+    ElseIf (CInt(GetNumberic(Mid(sys_time1, 3, 2))) > CInt(GetNumberic(Mid(sys_time2, 3, 2)))) Then 
         CompareDateTime = TDateCompareResult.GreaterThanValue
         Exit Function
     End If
@@ -639,26 +640,26 @@ Public Function CompareDateTime(ByVal sys_time1 As String, ByVal sys_time2 As St
     End If
 
 
-    If (CInt(GetNumberic(Mid(sys_time1, 10, 2))) < CInt(GetNumberic(Mid(sys_time2, 10, 2)))) Then
+    If (CInt(GetNumberic(Mid(sys_time1, 7, 2))) < CInt(GetNumberic(Mid(sys_time2, 7, 2)))) Then
         CompareDateTime = TDateCompareResult.LessThanValue
         Exit Function
-    ElseIf (CInt(GetNumberic(Mid(sys_time1, 10, 2))) > CInt(GetNumberic(Mid(sys_time2, 10, 2)))) Then 
+    ElseIf (CInt(GetNumberic(Mid(sys_time1, 7, 2))) > CInt(GetNumberic(Mid(sys_time2, 7, 2)))) Then 
         CompareDateTime = TDateCompareResult.GreaterThanValue
         Exit Function
     End If
 
-    If (CInt(GetNumberic(Mid(sys_time1, 13, 2))) < CInt(GetNumberic(Mid(sys_time2, 13, 2)))) Then
+    If (CInt(GetNumberic(Mid(sys_time1, 9, 2))) < CInt(GetNumberic(Mid(sys_time2, 9, 2)))) Then
         CompareDateTime = TDateCompareResult.LessThanValue
         Exit Function
-    ElseIf (CInt(GetNumberic(Mid(sys_time1, 13, 2))) > CInt(GetNumberic(Mid(sys_time2, 13, 2)))) Then 
+    ElseIf (CInt(GetNumberic(Mid(sys_time1, 9, 2))) > CInt(GetNumberic(Mid(sys_time2, 9, 2)))) Then 
         CompareDateTime = TDateCompareResult.GreaterThanValue
         Exit Function
     End If
 
-    If (CInt(GetNumberic(Mid(sys_time1, 16, 2))) < CInt(GetNumberic(Mid(sys_time2, 16, 2)))) Then
+    If (CInt(GetNumberic(Mid(sys_time1, 11, 2))) < CInt(GetNumberic(Mid(sys_time2, 11, 2)))) Then
         CompareDateTime = TDateCompareResult.LessThanValue
         Exit Function
-    ElseIf (CInt(GetNumberic(Mid(sys_time1, 16, 2))) > CInt(GetNumberic(Mid(sys_time2, 16, 2)))) Then 
+    ElseIf (CInt(GetNumberic(Mid(sys_time1, 11, 2))) > CInt(GetNumberic(Mid(sys_time2, 11, 2)))) Then 
         CompareDateTime = TDateCompareResult.GreaterThanValue
         Exit Function
     End If
@@ -692,10 +693,11 @@ Public Sub CheckIfCurrentTransactIsAfterArray()
 
     dateTime1 = ""
     StrToDateTimeDef(dateTime1, dateTime2, "")
+    ' Stamps are kept as ddmmyyHHMMSS, the form a live pass stores.
+    dateTime1 = Replace(Replace(dateTime1, "/", ""), ":", "")
 	
     Select Case CompareDateTime(WorkersTransactionsArray(CurrentTransact.WorkerNumber).last_entry_exit_date_time, dateTime1)
-        Case TDateCompareResult.LessThanValue
-        Case TDateCompareResult.EqualsValue
+        Case TDateCompareResult.LessThanValue, TDateCompareResult.EqualsValue
             date_ent = Date.Now
 			' Builds the PC clock stamp as six two-digit fields: day, month, year minus 2000,
 			' hour, minute and second.

@@ -195,8 +195,8 @@ Partial Public Module ModuleFiles
         Dim i As Integer
         WriteToLogFile1("entered FillDefFingerSetup")
 
-        struct_size = Marshal.SizeOf(UnionFingerSetup)
-        For i = 1 To struct_size Step 1
+        struct_size = UnionFingerSetup.array1.Length
+        For i = 0 To struct_size - 1 Step 1
             UnionFingerSetup.array1(i) = 0
         Next i
         CopyToArray(UnionFingerSetup.TFieldFingerSetup.zman_bein_shidurim, "255")
@@ -229,10 +229,11 @@ Partial Public Module ModuleFiles
     End Sub
 
     ''' <summary>
-    ''' Loads the settings in order: defaults first, then exactly Marshal.SizeOf(UnionFingerSetup)
-    ''' bytes from the setup file read into array1. A missing file leaves the defaults and returns
-    ''' RES_OPEN_LOAD_FILE_FAILED. A short file returns RES_READ_FILE_ERROR, but the bytes that were
-    ''' read have already replaced the defaults. Bytes beyond the structure size are ignored.
+    ''' Loads the settings in order: defaults first, then exactly the length of array1 (100000
+    ''' bytes) from the setup file read into array1, which ArrayToFingerSetup turns into the record.
+    ''' A missing file leaves the defaults and returns RES_OPEN_LOAD_FILE_FAILED. A short file
+    ''' returns RES_READ_FILE_ERROR and leaves the record at the defaults, though the bytes that
+    ''' were read have replaced array1. Bytes beyond the structure size are ignored.
     ''' </summary>
     Function FingerSetupLoadFromFile() As TLoadResult
         Dim file_name As String
@@ -255,7 +256,7 @@ Partial Public Module ModuleFiles
         fInfo = New FileInfo(file_name)
         fStream = fInfo.OpenRead
         fStream.Seek(0, SeekOrigin.Begin)
-        iSizeToRead = Marshal.SizeOf(UnionFingerSetup)
+        iSizeToRead = UnionFingerSetup.array1.Length
 
         readBytesCount = fStream.Read(UnionFingerSetup.array1, 0, iSizeToRead)
         If readBytesCount <> iSizeToRead Then
@@ -264,6 +265,7 @@ Partial Public Module ModuleFiles
             Return TLoadResult.RES_READ_FILE_ERROR
         End If
         fStream.Close()
+        FingerSetup.ArrayToFingerSetup()
 
         JBShowMessage("קובץ נקרא")
         Return TLoadResult.RES_LOAD_SUCCESS
@@ -278,7 +280,7 @@ Partial Public Module ModuleFiles
         CHM120SS500ASDK4DemoAPDlg_CHM120SS500ASDK4DemoAPDlg_CTrayDialog()
 
         res = FingerSetupLoadFromFile()
-
+        FingerSetup.FingerSetupToFormControls()
 
         b_in_http_sending = False
 
@@ -379,8 +381,8 @@ Partial Public Module ModuleFiles
 
     ''' <summary>
     ''' Maps the first command line to a cmd1 value by exact string match. An empty or unrecognised
-    ''' line gives CMD_NO_COMMAND. LEARN also requires a valid "CCCC-F" second line and otherwise
-    ''' gives CMD_NO_COMMAND.
+    ''' line gives CMD_NO_COMMAND. LEARN is returned whatever its second line holds: DoLEARN answers
+    ''' a line that is not "CCCC-F" with the reason.
     ''' </summary>
     Function AnalyzeFingerCmd(ByVal card_num As Integer, ByVal finger_num As Integer, _
                                 ByRef buf_read_from_finger_cmd_line1 As String, _
@@ -400,9 +402,7 @@ Partial Public Module ModuleFiles
 
         If buf_read_from_finger_cmd_line1 = "LEARN" Then
             res_str = ""
-            If SplitLine2_CardAndFingerNum(res_str, buf_read_from_finger_cmd_line2, finger_num, card_num) = False Then
-                Return cmd1.CMD_NO_COMMAND  'error
-            End If
+            SplitLine2_CardAndFingerNum(res_str, buf_read_from_finger_cmd_line2, finger_num, card_num)
             finger_cmd = cmd1.CMD_LEARN
             Return finger_cmd
         End If

@@ -137,9 +137,9 @@ do_not_get_server_time:
                 previous_date_time = DateAdd(DateInterval.Day, 1, CDate(Mid(WorkersTransactionsArray(transaction_worker_index).last_entry_exit_date_time, 1, 2) & "/" & Mid(WorkersTransactionsArray(transaction_worker_index).last_entry_exit_date_time, 3, 2) & "/" & Mid(WorkersTransactionsArray(transaction_worker_index).last_entry_exit_date_time, 5, 2)))
                 ' Only a scan falling on the day right after the last record can toggle. Any later
                 ' day leaves the default B.
-                SNS_compare_date_time_result = CompareDateDay(current_date_time_string, CStr(previous_date_time))
+                SNS_compare_date_time_result = CompareDateDay(current_date_time_string, previous_date_time.ToString("ddMMyy"))
                 If SNS_compare_date_time_result = TDateCompareResult.EqualsValue Then
-                    dbl_HoursBetweenTransactions = HoursBetween(CDate(current_date_time_string), CDate(WorkersTransactionsArray(transaction_worker_index).last_entry_exit_date_time))
+                    dbl_HoursBetweenTransactions = HoursBetween(Date.ParseExact(current_date_time_string, "ddMMyyHHmmss", Nothing), Date.ParseExact(WorkersTransactionsArray(transaction_worker_index).last_entry_exit_date_time, "ddMMyyHHmmss", Nothing))
                     ' Night shift rule. An entry at 22:00 followed by a scan at 06:00 the next day
                     ' is 8 hours apart and gives E. A scan at 11:00 is 13 hours apart and starts a
                     ' new B.
@@ -282,7 +282,7 @@ do_not_get_server_time:
         location_only = System.IO.Directory.GetCurrentDirectory()
         location_full = location_only & "\" & "ret_code.txt"
         local_file_name = location_full
-        url_to_send = "http://203.0.113.10:8000" & Str_params
+        url_to_send = CentralServerAddress() & Str_params
         success = True
         ' success is passed as b_WaitForEnd.
         FileDownloaded = GetFileFromInternet(location_full, url_to_send, success, strHtml)
@@ -448,7 +448,7 @@ do_not_get_server_time:
         location_only = System.IO.Directory.GetCurrentDirectory()
         location_full = location_only & "\" & "tdtd.txt"
         local_file_name = location_full
-        url_to_send = "http://203.0.113.10:8000" & Str_params
+        url_to_send = CentralServerAddress() & Str_params
         success = True
 
         ' If the old reply cannot be removed, the function gives up rather than risk parsing a
@@ -810,14 +810,15 @@ do_not_get_server_time:
     End Structure
 
     ''' <summary>
-    ''' Both fields start at offset 0 of a 100000-byte layout. initialize sizes array1 to 100000
-    ''' bytes (upper bound 99999), then initializes the setup fields.
+    ''' The setup record and its 100000-byte image, kept side by side: FingerSetupToArray and
+    ''' ArrayToFingerSetup convert between them. initialize sizes array1 to 100000 bytes (upper
+    ''' bound 99999), then initializes the setup fields.
     ''' </summary>
-    <StructLayout(LayoutKind.Explicit, Size:=100000), CLSCompliant(False)>
+    <CLSCompliant(False)>
     Public Structure TUnionFingerSetup
 
-        <FieldOffset(0)> Dim TFieldFingerSetup As TFingerSetup
-        <FieldOffset(0)> Dim array1() As Byte
+        Dim TFieldFingerSetup As TFingerSetup
+        Dim array1() As Byte
         Public Sub initialize()
             ReDim array1(99999)
             TFieldFingerSetup.Initialize()

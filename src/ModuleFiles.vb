@@ -6,6 +6,13 @@ Imports System.Math
 Partial Public Module ModuleFiles
     Private Const SERVER_ADDRESS = "http://203.0.113.10"
     Private Const WORKING_PORT = ":8000"
+    ''' <summary>
+    ''' The central server's address: the environment variable JB_SERVER_URL when it is set, else
+    ''' SERVER_ADDRESS with WORKING_PORT.
+    ''' </summary>
+    Public Function CentralServerAddress() As String
+        Return If(Environment.GetEnvironmentVariable("JB_SERVER_URL"), SERVER_ADDRESS & WORKING_PORT)
+    End Function
     Private ErrResult As UShort
     Private b_file_downloading_error As Boolean
     Private b_download_ended As Boolean
@@ -88,7 +95,6 @@ Partial Public Module ModuleFiles
     Public Const CH_STATUS = "S"c
     Public Const CH_DELETED = "D"c
     Public Const MAX_COMBO_ACCORDING = 12
-    Public Const MASK_PHONE_DIVUAH = &H40
     Public Const LEN_OF_TFINGER_SETUP = 99999
     Public Const MAX_RESERVED_FINGER_SETUP = 99711
 
@@ -227,13 +233,9 @@ Partial Public Module ModuleFiles
     Public last_error As String
     Public b_was_error As Boolean
 
-    <CLSCompliant(False)>
-    Public CurrentTransact As TTransaction
 
 
     Public WorkingFilesStructure As TWorkingFilesStructure
-    <CLSCompliant(False)>
-    Public WorkersTransactionsArray() As TWorkerTransactionsArray
     Public public_globals As TPublicGlobals
     Public f_do_close_application As Boolean
 
@@ -242,14 +244,8 @@ Partial Public Module ModuleFiles
     ''' index GetNextEnabledWorker can return.
     ''' </summary>
     Public WorkerCardNumber() As String
-    <CLSCompliant(False)>
-    Public WorkerCardNumberWord() As UShort
     Public WorkerCardNumber2() As String
-    <CLSCompliant(False)>
-    Public WorkerCardNumber2Word() As UShort
     Public WorkerCardNumber3() As String
-    <CLSCompliant(False)>
-    Public WorkerCardNumber3Word() As UShort
     Public WorkerName() As String
     Public gl_thilat_avoda() As String
     Public gl_sium_avoda() As String
@@ -281,8 +277,6 @@ Partial Public Module ModuleFiles
     ''' </summary>
     Public WorkersFingerBuf(255) As TWorkersFinger
     Private WorkersFingerBufArray(153000) As Byte
-    <CLSCompliant(False)>
-    Public UnionFingerSetup As New TUnionFingerSetup
     Public UnionInitRecord As New TUnionInitRecord
     Public UnionInitRecord2 As New TUnionInitRecord2
     Public Sub PlayWavSound(ByVal SoundName As String)
