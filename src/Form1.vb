@@ -88,24 +88,25 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Runs one command of the command file, counts down the pauses of automatic identification
-    ''' (it comes back on when count_start_auto_verify runs out) and, in central-server mode, sends
-    ''' the passes every count_from_last_shidur minutes. A command still running is not entered
-    ''' again: LEARN and VERIFY pump messages while they wait for Timer1 to see the finger.
+    ''' Counts down the pauses of automatic identification (it comes back on when
+    ''' count_start_auto_verify runs out), runs one command of the command file and, in
+    ''' central-server mode, sends the passes every count_from_last_shidur minutes. A command still
+    ''' running is not entered again: LEARN and VERIFY pump messages while they wait for Timer1 to
+    ''' see the finger.
     ''' </summary>
     Private Sub Timer2_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer2.Tick
         If b_skip_timer2 Then Exit Sub
         b_skip_timer2 = True
         Try
-            ReadExecuteFingerCmd()
-            ' An enrolment (DoStartEnroll) ends with its command.
-            state_what_to_read = Tstate_what_to_read.DETECT_FINGER
-
             If count_start_auto_verify > 0 Then
                 count_start_auto_verify = count_start_auto_verify - 1
                 If count_start_auto_verify = 0 Then b_auto_verify = True
             End If
             If timer_skip_2_minutes > 0 Then timer_skip_2_minutes = timer_skip_2_minutes - 1
+
+            ReadExecuteFingerCmd()
+            ' An enrolment (DoStartEnroll) ends with its command.
+            state_what_to_read = Tstate_what_to_read.DETECT_FINGER
 
             m_ticks_in_minute = m_ticks_in_minute + 1
             If m_ticks_in_minute < TICKS_IN_MINUTE Then Exit Sub

@@ -186,9 +186,9 @@ Partial Public Module ModuleFiles
     End Sub
 
     ''' <summary>
-    ''' Zeroes the setup's byte view and then writes the defaults. These defaults stay in place when
-    ''' the setup file is missing: interval text "255", zero transfers, send folder C:\JBCLOCK\SEND,
-    ''' temp counter 1, learn security level 4 and verify security level 5.
+    ''' Zeroes the setup's byte view and the record read from it, then writes the defaults. These
+    ''' defaults stay in place when the setup file is missing: interval text "255", zero transfers,
+    ''' send folder C:\JBCLOCK\SEND, temp counter 1, learn security level 4 and verify security level 5.
     ''' </summary>
     Sub FillDefFingerSetup()
         Dim struct_size As Integer
@@ -199,6 +199,7 @@ Partial Public Module ModuleFiles
         For i = 0 To struct_size - 1 Step 1
             UnionFingerSetup.array1(i) = 0
         Next i
+        FingerSetup.ArrayToFingerSetup()
         CopyToArray(UnionFingerSetup.TFieldFingerSetup.zman_bein_shidurim, "255")
         UnionFingerSetup.TFieldFingerSetup.zman_bein_shidurimLen = "255".Length
         UnionFingerSetup.TFieldFingerSetup.haavarot_bein_shidurim = 0
@@ -853,9 +854,10 @@ Partial Public Module ModuleFiles
     End Function
 
     ''' <summary>
-    ''' Full reload on request: ini settings, transactions array, working files, and the enrollment
-    ''' buffer, then the status form is refreshed. It is skipped entirely while another reload holds
-    ''' b_in_reread_ini_wrk, and the guard is released only after every step has run.
+    ''' Full reload on request: ini settings, transactions array, working files, the finger setup and
+    ''' the enrollment buffer, then the status form is refreshed. It is skipped entirely while
+    ''' another reload holds b_in_reread_ini_wrk, and the guard is released only after every step
+    ''' has run.
     ''' </summary>
     Sub refresh1FromC()
         Dim res As TLoadResult
@@ -870,6 +872,9 @@ Partial Public Module ModuleFiles
             CHM120SS500ASDK4DemoAPDlg_FillWorkersTransactionsArray()
 
             ReadLastWorkersTransactionsFromWrkFiles(False, 0)
+
+            ' StartFromIniFiles has reset the finger setup, so it is read again.
+            FingerSetupLoadFromFile()
 
             res = ReadFingerBufferFromFile()
 

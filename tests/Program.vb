@@ -61,6 +61,14 @@ Public Module Program
         SharedFolder = Path.Combine(Root, "shared")
         Directory.CreateDirectory(SharedFolder)
         Directory.SetCurrentDirectory(Root)
+        ' the state a fresh process of the program starts with
+        UnionFingerSetup = New TUnionFingerSetup()
+        count_start_auto_verify = 0
+        timer_skip_2_minutes = 0
+        count_minute = 0
+        LastServerDate = Nothing
+        UpdateTimeFromServerCount = 0
+        last_error = ""
         Dim local(RECORD_SIZE - 1) As Byte
         PutText(local, 6, SharedFolder)
         File.WriteAllBytes(Path.Combine(Root, "jb_log.INI"), local)
@@ -151,6 +159,15 @@ Public Module Program
         Return picture
     End Function
 
+    ''' <summary>The picture of seed with its top rows taken from the picture of other_seed.</summary>
+    Public Function NearPicture(ByVal seed As Integer, ByVal other_seed As Integer, ByVal rows As Integer) As Bitmap
+        Dim picture As Bitmap = FingerPicture(seed)
+        Using g As Graphics = Graphics.FromImage(picture)
+            g.DrawImage(FingerPicture(other_seed), New Rectangle(0, 0, 130, rows), New Rectangle(0, 0, 130, rows), GraphicsUnit.Pixel)
+        End Using
+        Return picture
+    End Function
+
     ''' <summary>Puts a finger on the sensor; with lift_after_seconds it is lifted again then.</summary>
     Public Sub PutFinger(ByVal picture As Bitmap, Optional ByVal lift_after_seconds As Double = 0)
         picture.Save(Path.Combine(Root, "finger.bmp"), ImageFormat.Bmp)
@@ -182,6 +199,16 @@ Public Module Program
         PutFinger(picture, 2)
         Return RunCommand("LEARN", card_and_finger)
     End Function
+
+    ''' <summary>
+    ''' Enrolls the picture for the card and lets automatic identification run again, as the
+    ''' attendance program does after an enrolment.
+    ''' </summary>
+    Public Sub Enroll(ByVal card_and_finger As String, ByVal picture As Bitmap)
+        Assert.EndsWith("-000", Learn(card_and_finger, picture)(0))
+        SendCommand("START_AUTO_VERIFY")
+        SendCommand("END_LEARN")
+    End Sub
 
     Public Function SoundsPlayed() As String()
         Dim file_name As String = Path.Combine(Root, "sounds_played.txt")
@@ -229,4 +256,29 @@ Public Module Program
                             End Function, 10), "the stand-in server did not start")
         Return server
     End Function
+End Module
+
+Public Module SetupFile
+    ''' <summary>Writes fing_setup.ini in the layout of FingerSetup.FingerSetupToArray.</summary>
+    Public Sub WriteFingerSetup(ByVal send_to_server As Boolean, ByVal code As Integer, ByVal minutes As String, ByVal transfers As Integer,
+                                ByVal send_folder As String, ByVal time_from_server As Boolean, ByVal learn_level As Byte, ByVal verify_level As Byte)
+        Dim setup(99999) As Byte
+        setup(0) = If(send_to_server, CByte(&HFF), CByte(0))
+        setup(1) = CByte(code \ 256)
+        setup(2) = CByte(code Mod 256)
+        setup(3) = CByte(minutes.Length)
+        For i As Integer = 0 To minutes.Length - 1
+            setup(4 + i) = CByte(AscW(minutes(i)))
+        Next
+        setup(26) = CByte(transfers \ 256)
+        setup(27) = CByte(transfers Mod 256)
+        setup(28) = CByte(send_folder.Length)
+        For i As Integer = 0 To send_folder.Length - 1
+            setup(29 + i) = CByte(AscW(send_folder(i)))
+        Next
+        setup(288) = If(time_from_server, CByte(&HFF), CByte(0))
+        setup(289) = learn_level
+        setup(290) = verify_level
+        File.WriteAllBytes(Path.Combine(SharedFolder, "fing_setup.ini"), setup)
+    End Sub
 End Module
