@@ -69,6 +69,8 @@ Public Module Program
         LastServerDate = Nothing
         UpdateTimeFromServerCount = 0
         last_error = ""
+        ' no run reaches the server address fixed in the code: port 9 of this machine answers nothing
+        Environment.SetEnvironmentVariable("JB_SERVER_URL", "http://127.0.0.1:9")
         Dim local(RECORD_SIZE - 1) As Byte
         PutText(local, 6, SharedFolder)
         File.WriteAllBytes(Path.Combine(Root, "jb_log.INI"), local)
@@ -91,7 +93,8 @@ Public Module Program
         File.WriteAllBytes(Path.Combine(SharedFolder, "jb_log.INI"), record)
     End Sub
 
-    Private Sub PutText(ByVal record() As Byte, ByVal length_offset As Integer, ByVal text As String)
+    ''' <summary>A length byte at length_offset and the text after it, one byte a character.</summary>
+    Public Sub PutText(ByVal record() As Byte, ByVal length_offset As Integer, ByVal text As String)
         record(length_offset) = CByte(text.Length)
         For i As Integer = 0 To text.Length - 1
             record(length_offset + 1 + i) = CByte(AscW(text(i)))
@@ -266,16 +269,10 @@ Public Module SetupFile
         setup(0) = If(send_to_server, CByte(&HFF), CByte(0))
         setup(1) = CByte(code \ 256)
         setup(2) = CByte(code Mod 256)
-        setup(3) = CByte(minutes.Length)
-        For i As Integer = 0 To minutes.Length - 1
-            setup(4 + i) = CByte(AscW(minutes(i)))
-        Next
+        PutText(setup, 3, minutes)
         setup(26) = CByte(transfers \ 256)
         setup(27) = CByte(transfers Mod 256)
-        setup(28) = CByte(send_folder.Length)
-        For i As Integer = 0 To send_folder.Length - 1
-            setup(29 + i) = CByte(AscW(send_folder(i)))
-        Next
+        PutText(setup, 28, send_folder)
         setup(288) = If(time_from_server, CByte(&HFF), CByte(0))
         setup(289) = learn_level
         setup(290) = verify_level

@@ -87,7 +87,6 @@ Public Class SetupTests
                         ' a pass goes to the send folder
                         SendCommand("START_AUTO_VERIFY")
                         SendCommand("END_LEARN")
-                        Environment.SetEnvironmentVariable("JB_SERVER_URL", "http://127.0.0.1:9")
                         Touch(FingerPicture(1))
                         Assert.Single(ReadLines(Path.Combine(send_folder, "t0000.tmp")))
                     End Sub)
