@@ -133,12 +133,13 @@ Public Class PassTests
                         NewRun("57:Dana")
                         StartProgram()
                         Dim line As String = ""
-                        For Each pass As String() In {({"1015", "B", "171226101500"}),
-                                                      ({"0900", "E", "171226101500"}),
-                                                      ({"1100", "E", "171226110000"})}
-                            PrepareWorkingFileLine("57", "171226", pass(0), CChar(pass(1)), "0"c, 0, line)
+                        Dim yesterday As String = Date.Now.AddDays(-1).ToString("ddMMyy")
+                        For Each pass As String() In {({"1015", "B", yesterday & "101500"}),
+                                                      ({"0900", "E", yesterday & "101500"}),
+                                                      ({"1100", "E", yesterday & "110000"})}
+                            PrepareWorkingFileLine("57", yesterday, pass(0), CChar(pass(1)), "0"c, 0, line)
                             Assert.True(McrDecodeWorkingFileLine(line.TrimEnd(), True, False, True))
-                            Assert.Equal("17/12/26", ArrayToString(CurrentTransact.StrDate, CurrentTransact.StrDateLen))
+                            Assert.Equal(Date.Now.AddDays(-1).ToString("dd/MM/yy"), ArrayToString(CurrentTransact.StrDate, CurrentTransact.StrDateLen))
                             Assert.Equal(0, CurrentTransact.WorkerNumber)
                             CheckIfCurrentTransactIsAfterArray()
                             Assert.Equal(pass(2), WorkersTransactionsArray(0).last_entry_exit_date_time)
@@ -149,7 +150,7 @@ Public Class PassTests
                         PrepareWorkingFileLine("57", Date.Now.AddDays(2).ToString("ddMMyy"), "0800", "B"c, "0"c, 0, line)
                         Assert.True(McrDecodeWorkingFileLine(line.TrimEnd(), True, False, True))
                         CheckIfCurrentTransactIsAfterArray()
-                        Assert.Equal("171226110000", WorkersTransactionsArray(0).last_entry_exit_date_time)
+                        Assert.Equal(yesterday & "110000", WorkersTransactionsArray(0).last_entry_exit_date_time)
                     End Sub)
     End Sub
 
