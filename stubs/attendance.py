@@ -6,13 +6,15 @@ here). It writes the files that program keeps and talks to this one through the 
       writes jb_log.INI in the current folder (pointing at SHARED_FOLDER), the shared jb_log.INI
       with the given workers (START/END as ddmmyy) and an empty fingers2.ini
   attendance.py cmd SHARED_FOLDER COMMAND [ARGUMENT]
-      writes finger_cmd.txt and prints finger_res.txt when the reply comes
+      writes finger_cmd.txt and prints finger_res.txt when the reply comes (STOP_AUTO_VERIFY,
+      START_AUTO_VERIFY and END_LEARN have none: it returns once the command is taken)
 """
 import os
 import sys
 import time
 
 RECORD_SIZE = 102000
+NO_REPLY = ('STOP_AUTO_VERIFY', 'START_AUTO_VERIFY', 'END_LEARN')
 WORKER_BASE, WORKER_DELTA = 2006, 150
 
 
@@ -51,7 +53,10 @@ def command(shared, lines, timeout=120):
         f.write('\n'.join(lines) + '\n')
     deadline = time.time() + timeout
     while time.time() < deadline:
-        if os.path.exists(result) and not os.path.exists(os.path.join(shared, 'finger_cmd.txt')):
+        taken = not os.path.exists(os.path.join(shared, 'finger_cmd.txt'))
+        if taken and lines[0] in NO_REPLY:
+            return 0
+        if taken and os.path.exists(result):
             time.sleep(0.3)
             with open(result, encoding='utf-8-sig') as f:
                 sys.stdout.write(f.read())
