@@ -40,9 +40,9 @@ Namespace Chilkat
 
         ''' <summary>Writes the text to the file in the named charset.</summary>
         Public Function saveToFile(ByVal path As String, ByVal charset As String) As Boolean
-            Dim encoding As Encoding = encoding.GetEncoding(charset)
-            If TypeOf encoding Is UTF8Encoding Then encoding = New UTF8Encoding(False)
-            File.WriteAllText(path, m_Text, encoding)
+            Dim text_encoding As Encoding = Encoding.GetEncoding(charset)
+            If TypeOf text_encoding Is UTF8Encoding Then text_encoding = New UTF8Encoding(False)
+            File.WriteAllText(path, m_Text, text_encoding)
             Return True
         End Function
     End Class
