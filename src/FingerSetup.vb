@@ -240,8 +240,7 @@ Public Class FingerSetup
 
     ''' <summary>
     ''' Serializes the record and writes the whole of array1 to the shared settings file, then
-    ''' reports it with a message. A failing write throws out of WriteAllBytes before the success
-    ''' code is set.
+    ''' reports it with a message. A failing write is reported too and gives RES_WRITE_FILE_ERROR.
     ''' </summary>
     Public Function SaveFingerSetupToSharedDisk() As TSaveResult
 
@@ -257,7 +256,12 @@ Public Class FingerSetup
         ClearLastServerTime()
         FingerSetupToArray()
         ' Append is False, so the file is replaced rather than extended.
-        My.Computer.FileSystem.WriteAllBytes(file_path_name_str, UnionFingerSetup.array1, False)
+        Try
+            My.Computer.FileSystem.WriteAllBytes(file_path_name_str, UnionFingerSetup.array1, False)
+        Catch ex As Exception
+            JBShowMessage("לא נשמר fing_setup.ini קובץ")
+            Return TSaveResult.RES_WRITE_FILE_ERROR
+        End Try
         JBShowMessage("נשמר fing_setup.ini קובץ")
         SaveFingerSetupToSharedDisk = TSaveResult.RES_SAVE_SUCCESS
 
@@ -313,6 +317,11 @@ Public Class FingerSetup
             End If
             Exit Sub
         End If
+        ' A customer code that does not fit its two bytes is not saved, and the record stays as it is.
+        If Val(TextBoxCodLakoah.Text) < 0 Or Val(TextBoxCodLakoah.Text) > UShort.MaxValue Then
+            JBShowMessage("קוד לקוח שגוי")
+            Exit Sub
+        End If
         ClearLastServerTime()
         ' The record and the union are reset first, so fields not shown on the form start from
         ' their initialized values rather than the loaded ones.
@@ -333,7 +342,7 @@ Public Class FingerSetup
 
         code_lakoahStr = TextBoxCodLakoah.Text
         ' Val reads the leading number and ignores the rest: "12ab" gives 12 and an empty box
-        ' gives 0. Values over 65535 overflow CUShort.
+        ' gives 0.
         UnionFingerSetup.TFieldFingerSetup.code_lakoah = CUShort(Val(code_lakoahStr))
 
         CopyToArray(UnionFingerSetup.TFieldFingerSetup.zman_bein_shidurim, TextBoxEDIT_ZMAN_BEIN_SHIDURIM.Text)

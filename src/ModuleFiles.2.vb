@@ -584,7 +584,7 @@ Public Function McrDecodeWorkingFileLine(ByRef StrArg As String, ByVal b_skip_di
     ' this point.
     If chr_dir <> AscW("F"c) Then
         Dim i As Integer
-        For i = 1 To CurrentTransact.StrDateLen
+        For i = 0 To CurrentTransact.StrDateLen - 1
             current_date(i) = CurrentTransact.StrDate(i)
         Next i
         current_dateLen = CurrentTransact.StrDateLen

@@ -331,7 +331,7 @@ Partial Public Module ModuleFiles
             End Using
 
         Catch ex As Exception
-
+            b_was_error = True
         End Try
         Return b_was_error
     End Function
@@ -571,8 +571,13 @@ Partial Public Module ModuleFiles
             'file exists -overwrite it
         End If
 
-        ' With append set to False, WriteAllBytes replaces any existing file completely.
-        My.Computer.FileSystem.WriteAllBytes(ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen), WorkersFingerBufArray, False)
+        ' With append set to False, WriteAllBytes replaces any existing file completely; a file
+        ' that cannot be written gives RES_WRITE_FILE_ERROR.
+        Try
+            My.Computer.FileSystem.WriteAllBytes(ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen), WorkersFingerBufArray, False)
+        Catch ex As Exception
+            Return FingerSetup.TSaveResult.RES_WRITE_FILE_ERROR
+        End Try
         JBShowMessage("נשמר 'fingers2.ini' קובץ")
 
         Return FingerSetup.TSaveResult.RES_SAVE_SUCCESS

@@ -146,6 +146,7 @@ Partial Public Module ModuleFiles
                                 msg_heb = lastSysTime + "-" + 1.ToString("D3")
                                 Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_START_ENROLL_NIHSHAL, msgtime)
                                 b_auto_verify = True
+                                Exit Select
 
                             End If
                             msg_heb_sub = ""
@@ -155,12 +156,18 @@ Partial Public Module ModuleFiles
 
                                 Dim SaveResult As FingerSetup.TSaveResult
                                 ' On success the updated buffer is written back to the fingerprint
-                                ' file before the result is reported and the sound is played.
+                                ' file before the result is reported and the sound is played; a
+                                ' failed save is reported as a failed learn with the file's path.
                                 SaveResult = SaveFingerBufferToFile()
 
-                                msg_heb = lastSysTime + "-" + 0.ToString("D3")
-                                Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_LIMUD_HITSLIAH, msg_heb_sub)
-                                Call PlayWavSound("done.wav")
+                                If SaveResult = FingerSetup.TSaveResult.RES_SAVE_SUCCESS Then
+                                    msg_heb = lastSysTime + "-" + 0.ToString("D3")
+                                    Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_LIMUD_HITSLIAH, msg_heb_sub)
+                                    Call PlayWavSound("done.wav")
+                                Else
+                                    msg_heb = lastSysTime + "-" + 2.ToString("D3")
+                                    Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_LIMUD_NIHSHAL, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
+                                End If
 
                             Else
                                 msg_heb = lastSysTime + "-" + 2.ToString("D3")

@@ -523,9 +523,9 @@ do_not_get_server_time:
         ' Combined as "dd/MM/yy HH:mm:ss", the date first, to match the format array.
         str_time = str_date & " " & str_time
         Try
-            ' In ParseExact, "/" in the format means the current culture's date separator, and the
-            ' two-digit year is expanded by that culture's calendar.
-            newdate = Date.ParseExact(str_time, formats, System.Globalization.CultureInfo.CurrentCulture, Globalization.DateTimeStyles.None)
+            ' The invariant culture reads "/" in the format as the slash the reply holds, whatever
+            ' the machine's date separator.
+            newdate = Date.ParseExact(str_time, formats, System.Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None)
             GetTimeViaHTTP = newdate
         Catch ex
             ' A failed parse returns newdate, which is still the default Date at this point.
@@ -593,7 +593,8 @@ do_not_get_server_time:
     End Sub
 
     ''' <summary>
-    ''' Runs the send for file 0. Then, if file 1 exists, it deletes file 1 and runs the send again.
+    ''' Runs the send for file 0. Then, if file 1 exists, it moves file 1's passes to the end of file
+    ''' 0 and runs the send again.
     ''' b_disable_finger_read stays True between the two sends, so scans arriving then get Busy.wav.
     ''' It is cleared at the end whatever the outcome.
     ''' </summary>
@@ -612,7 +613,7 @@ do_not_get_server_time:
         last_file_to_send = ""
         GetFileNameFTPToSend(last_file_to_send, 1)      'file 1 is the single file to send before switching to new file
         If My.Computer.FileSystem.FileExists(last_file_to_send) Then
-            file_name_ftp_to_send = last_file_to_send
+            My.Computer.FileSystem.WriteAllText(file_name_ftp_to_send, My.Computer.FileSystem.ReadAllText(last_file_to_send), True)
             My.Computer.FileSystem.DeleteFile(last_file_to_send)
             b_disable_finger_read = False
             SendTransactionsToServerMerkazi()

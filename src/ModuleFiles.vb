@@ -32,12 +32,12 @@ Partial Public Module ModuleFiles
     ''' The "A" alias makes the sound name marshal as an ANSI string; the call returns only after
     ''' the sound ends unless SND_ASYNC is in the flags.
     ''' </summary>
-    Declare Function sndPlaySound Lib "WINMM.DLL" Alias "sndPlaySoundA" (ByVal lpszSoundName As String, ByVal uFlags As Long) As Long
+    Declare Function sndPlaySound Lib "WINMM.DLL" Alias "sndPlaySoundA" (ByVal lpszSoundName As String, ByVal uFlags As Integer) As Integer
     ''' <summary>
     ''' Blocks the calling thread for the given milliseconds, so called from the UI thread it
     ''' freezes the form for that time.
     ''' </summary>
-    Declare Sub Sleep Lib "kernel32" Alias "Sleep" (ByVal dwMilliseconds As Long)
+    Declare Sub Sleep Lib "kernel32" Alias "Sleep" (ByVal dwMilliseconds As Integer)
 
     Public b_finger_on As Boolean
     Public gl_buf_read_from_finger_cmd_line2 As String

@@ -4,12 +4,12 @@
 #include <stdio.h>
 #include <unistd.h>
 
-void Sleep(long milliseconds)
+void Sleep(unsigned int milliseconds)
 {
-    usleep(milliseconds * 1000);
+    usleep((useconds_t)milliseconds * 1000);
 }
 
-long sndPlaySoundA(const char *sound_name, long flags)
+int sndPlaySoundA(const char *sound_name, unsigned int flags)
 {
     FILE *f = fopen("sounds_played.txt", "a");
     if (f == NULL)

@@ -140,6 +140,7 @@ Public Class PassTests
                             PrepareWorkingFileLine("57", yesterday, pass(0), CChar(pass(1)), "0"c, 0, line)
                             Assert.True(McrDecodeWorkingFileLine(line.TrimEnd(), True, False, True))
                             Assert.Equal(Date.Now.AddDays(-1).ToString("dd/MM/yy"), ArrayToString(CurrentTransact.StrDate, CurrentTransact.StrDateLen))
+                            Assert.Equal(Date.Now.AddDays(-1).ToString("dd/MM/yy"), ArrayToString(current_date, current_dateLen))
                             Assert.Equal(0, CurrentTransact.WorkerNumber)
                             CheckIfCurrentTransactIsAfterArray()
                             Assert.Equal(pass(2), WorkersTransactionsArray(0).last_entry_exit_date_time)

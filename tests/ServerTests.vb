@@ -125,6 +125,28 @@ Public Class ServerTests
     End Sub
 
     <Fact>
+    Public Sub PassesTakenDuringSendAreSentNext()
+        Dim server As Process = Nothing
+        OnNewThread(Sub()
+                        NewRun("57:Dana")
+                        Directory.CreateDirectory(SendFolder())
+                        WriteFingerSetup(True, 7, "255", 0, SendFolder(), False, 4, 5)
+                        StartProgram()
+                        server = StartServer(PassesFile())
+                        ' t0001.tmp holds the passes taken while a send runs
+                        Dim line As String = ""
+                        PrepareWorkingFileLine("57", "011226", "0800", "B"c, "0"c, 0, line)
+                        File.WriteAllText(Path.Combine(SendFolder(), "t0000.tmp"), line)
+                        PrepareWorkingFileLine("57", "011226", "1700", "E"c, "0"c, 0, line)
+                        File.WriteAllText(Path.Combine(SendFolder(), "t0001.tmp"), line)
+                        DoSendTransactionsToServerMerkazi()
+                        Assert.Equal({"0007 0057 1 01/12/26 08:00", "0007 0057 2 01/12/26 17:00"}, ReadLines(PassesFile()))
+                        Assert.Empty(Directory.GetFiles(SendFolder()))
+                    End Sub)
+        server.Kill()
+    End Sub
+
+    <Fact>
     Public Sub SendSkipsLinesThatAreNoPasses()
         Dim server As Process = Nothing
         OnNewThread(Sub()

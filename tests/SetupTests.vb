@@ -93,6 +93,19 @@ Public Class SetupTests
     End Sub
 
     <Fact>
+    Public Sub SaveThatCannotBeWrittenIsTold()
+        OnNewThread(Sub()
+                        NewRun("57:Dana")
+                        StartProgram()
+                        Directory.CreateDirectory(Path.Combine(SharedFolder, "fing_setup.ini"))
+                        OpenAndUnlock()
+                        SetupWindow().TextBoxEDIT_SIFRIAT_NETUNIM_LE_SHIDUR.Text = Root
+                        SetupWindow().btnShmor.PerformClick()
+                        Assert.Equal("לא נשמר fing_setup.ini קובץ", MainWindow().StatusBar.Text)
+                    End Sub)
+    End Sub
+
+    <Fact>
     Public Sub SetupArrayRoundTripsAtOffsets()
         OnNewThread(Sub()
                         Dim setup As FingerSetup = SetupWindow()
