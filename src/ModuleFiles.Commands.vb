@@ -142,8 +142,8 @@ Partial Public Module ModuleFiles
                             If DoStartEnroll(msgtime, False) = False Then
 
                                 ' Example: with lastSysTime "A12" this gives "A12-001";
-                                ' 1.ToString("D3") pads the code to three digits.
-                                msg_heb = lastSysTime + "-" + 1.ToString("D3")
+                                ' ToString("D3") pads the code to three digits.
+                                msg_heb = lastSysTime + "-" + ERROR_CODE_START_ENROLL_NIHSHAL.ToString("D3")
                                 Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_START_ENROLL_NIHSHAL, msgtime)
                                 b_auto_verify = True
                                 Exit Select
@@ -161,34 +161,34 @@ Partial Public Module ModuleFiles
                                 SaveResult = SaveFingerBufferToFile()
 
                                 If SaveResult = FingerSetup.TSaveResult.RES_SAVE_SUCCESS Then
-                                    msg_heb = lastSysTime + "-" + 0.ToString("D3")
+                                    msg_heb = lastSysTime + "-" + ERROR_CODE_LIMUD_HITSLIAH.ToString("D3")
                                     Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_LIMUD_HITSLIAH, msg_heb_sub)
                                     Call PlayWavSound("done.wav")
                                 Else
-                                    msg_heb = lastSysTime + "-" + 2.ToString("D3")
+                                    msg_heb = lastSysTime + "-" + ERROR_CODE_LIMUD_NIHSHAL.ToString("D3")
                                     Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_LIMUD_NIHSHAL, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
                                 End If
 
                             Else
-                                msg_heb = lastSysTime + "-" + 2.ToString("D3")
+                                msg_heb = lastSysTime + "-" + ERROR_CODE_LIMUD_NIHSHAL.ToString("D3")
                                 Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_LIMUD_NIHSHAL, msg_heb_sub)
 
                             End If
                             b_auto_verify = True
                         Case TLoadResult.RES_OPEN_LOAD_FILE_FAILED
-                            msg_heb = lastSysTime + "-" + 3.ToString("d3")
+                            msg_heb = lastSysTime + "-" + ERROR_CODE_TEINAT_KOVETS_NIHSHELA.ToString("d3")
                             ' For load failures the detail field carries the fingerprint file
                             ' path, so the reader of the result can see which file failed.
                             Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_TEINAT_KOVETS_NIHSHELA, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
                             b_auto_verify = True
 
                         Case TLoadResult.RES_READ_FILE_ERROR
-                            msg_heb = lastSysTime + "-" + 4.ToString("d3")
+                            msg_heb = lastSysTime + "-" + ERROR_CODE_KRIAT_KOVETS_NIHSHELA.ToString("d3")
                             Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_KRIAT_KOVETS_NIHSHELA, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
                             b_auto_verify = True
 
                         Case TLoadResult.RES_CLOSE_LOAD_FILE_ERROR
-                            msg_heb = lastSysTime + "-" + 5.ToString("d3")
+                            msg_heb = lastSysTime + "-" + ERROR_CODE_SGIRAT_KOVETS_NIHSHELA.ToString("d3")
                             Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_SGIRAT_KOVETS_NIHSHELA, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
                             b_auto_verify = True
                     End Select
@@ -205,31 +205,31 @@ Partial Public Module ModuleFiles
                         Case TLoadResult.RES_LOAD_SUCCESS
                             res = Form1.JBDoVerify(quality, False, res_code, False, False)
                             If res = False Then
-                                msg_heb = lastSysTime + "-" + 6.ToString("d3")
+                                msg_heb = lastSysTime + "-" + ERROR_CODE_BDIKA_NIHSHELA.ToString("d3")
                                 ' The detail field is "Q", the status progress bar value padded to
                                 ' three digits, a space, and the quality text from JBDoVerify; a
                                 ' value of 85 gives "Q085 " followed by the quality.
                                 Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_BDIKA_NIHSHELA, "Q" + FormStatus.StatusProgressBar.Value.ToString("d3") + " " + quality)
 
                             Else
-                                msg_heb = lastSysTime + "-" + 7.ToString("d3")
+                                msg_heb = lastSysTime + "-" + ERROR_CODE_BDIKA_HITSLIHA.ToString("d3")
                                 Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_BDIKA_HITSLIHA, "Q" + FormStatus.StatusProgressBar.Value.ToString("d3") + " " + quality)
 
                             End If
                             b_auto_verify = True
 
                         Case TLoadResult.RES_OPEN_LOAD_FILE_FAILED
-                            msg_heb = lastSysTime + "-" + 3.ToString("d3")
+                            msg_heb = lastSysTime + "-" + ERROR_CODE_TEINAT_KOVETS_NIHSHELA.ToString("d3")
                             Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_TEINAT_KOVETS_NIHSHELA, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
                             b_auto_verify = True
 
                         Case TLoadResult.RES_READ_FILE_ERROR
-                            msg_heb = lastSysTime + "-" + 4.ToString("d3")
+                            msg_heb = lastSysTime + "-" + ERROR_CODE_KRIAT_KOVETS_NIHSHELA.ToString("d3")
                             Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_KRIAT_KOVETS_NIHSHELA, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
                             b_auto_verify = True
 
                         Case TLoadResult.RES_CLOSE_LOAD_FILE_ERROR
-                            msg_heb = lastSysTime + "-" + 5.ToString("d3")
+                            msg_heb = lastSysTime + "-" + ERROR_CODE_SGIRAT_KOVETS_NIHSHELA.ToString("d3")
                             Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_SGIRAT_KOVETS_NIHSHELA, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
                             b_auto_verify = True
                     End Select
@@ -250,11 +250,11 @@ Partial Public Module ModuleFiles
 
         ' Reallocated and re-initialised on every call, so entries past the end of a shorter file
         ' are blank rather than left over from an earlier load.
-        ReDim WorkersFingerBuf(255)
+        ReDim WorkersFingerBuf(MAX_ENROLLED_FINGER_NUM - 1)
 
         WriteToLogFile1("entered ReadFingerBufferFromFile")
         Dim i As Integer
-        For i = 0 To 255
+        For i = 0 To MAX_ENROLLED_FINGER_NUM - 1
             WorkersFingerBuf(i).Initialize()
         Next
 
@@ -298,7 +298,7 @@ Partial Public Module ModuleFiles
             WorkersFingerBuf(index).worker_finger_index = WorkersFingerBufArray(count)
             count += 1
 
-            For i = 0 To 511
+            For i = 0 To MAX_LEN_M_SABUF - 1
                 WorkersFingerBuf(index).m_SAbuf(i) = WorkersFingerBufArray(count)
                 count += 1 'טעינת טביעות אצבע לפי קוד כרטסת
             Next
@@ -308,7 +308,7 @@ Partial Public Module ModuleFiles
             count += MAX_RESERVED_TWORKER_FINGER
 
             index += 1
-        Loop While index <= 255
+        Loop While index < MAX_ENROLLED_FINGER_NUM
         max_learned_fingers = fingers_count
         ' Rounds down to a multiple of 5: 13 records give Fix(13/5)*5 = 10, and 4 records give 0.
         max_learned_fingers = Fix(max_learned_fingers / 5) * 5
@@ -353,11 +353,11 @@ Partial Public Module ModuleFiles
         WriteToLogFile1("entered GetWorkerIndexByCardNo")
         If card_number = 0 Then
             WriteToLogFile1("Card number = 0")
-            GetWorkerTransactionsIndexByCardNo = -2
+            GetWorkerTransactionsIndexByCardNo = ERR_WORKER_NOT_FOUND
             Exit Function
         End If
 
-        For worker_index = 0 To 199
+        For worker_index = 0 To MAX_USED_WORKERS - 1
             For card_index = 0 To 2
                 ' Card numbers are stored as text and compared after GetNumberic, so stored "0057"
                 ' matches card_number 57.
@@ -378,7 +378,7 @@ Partial Public Module ModuleFiles
         End If
 
         global_Last_Card = card_number
-        GetWorkerTransactionsIndexByCardNo = -2
+        GetWorkerTransactionsIndexByCardNo = ERR_WORKER_NOT_FOUND
     End Function
     ''' <summary>
     ''' Marks both the card's own update file and the all-cards file by overwriting each with a
@@ -524,7 +524,7 @@ Partial Public Module ModuleFiles
         ' the fixed constant below is returned instead of a seconds count.
         DayDiff = DateAndTime.DateDiff(DateInterval.Hour, Date1, Date2, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
         If DayDiff > 1 Then
-            SecondsBetween = &H1869F
+            SecondsBetween = 99999
             Exit Function
         End If
         SecondsBetween = DateAndTime.DateDiff(DateInterval.Second, Date1, Date2, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)

@@ -285,7 +285,7 @@ Partial Public Module ModuleFiles
 
         b_in_http_sending = False
 
-        count_retries_shidur_http = 3
+        count_retries_shidur_http = DEF_RETRIES_HTTP
 
         b_disable_finger_read = False
 
@@ -487,15 +487,15 @@ Partial Public Module ModuleFiles
     ''' </summary>
     Sub ClearFingerBufRec(ByVal index1 As Integer)
         Dim i As Integer
-        If index1 < 0 Or index1 > 255 Then Exit Sub
+        If index1 < 0 Or index1 >= MAX_ENROLLED_FINGER_NUM Then Exit Sub
         WorkersFingerBuf(index1).status = 0
         WorkersFingerBuf(index1).worker_finger_card_no = 0     'not relevant in array 1 unique worker barcode j/s
 
         WorkersFingerBuf(index1).worker_finger_index = 0
-        For i = 0 To 511 'FINGER_SA_BUF_LEN - 1
+        For i = 0 To MAX_LEN_M_SABUF - 1
             WorkersFingerBuf(index1).m_SAbuf(i) = 0
         Next i
-        For i = 0 To 81
+        For i = 0 To MAX_RESERVED_TWORKER_FINGER - 1
             WorkersFingerBuf(index1).reserved(i) = 0
         Next i
     End Sub
@@ -506,7 +506,7 @@ Partial Public Module ModuleFiles
     Sub InitEnrollBuffer()
         Dim i As Integer
         WriteToLogFile1("entered InitEnrollBuffer")
-        For i = 0 To 255 ' FINGER_BUF_SIZE - 1
+        For i = 0 To MAX_ENROLLED_FINGER_NUM - 1
             ClearFingerBufRec(i)
         Next i
     End Sub
@@ -531,15 +531,15 @@ Partial Public Module ModuleFiles
         j = 0
         fileIndex = 0
 
-        If max_learned_fingers > 256 Then
-            max_learned_fingers = 256
+        If max_learned_fingers > MAX_ENROLLED_FINGER_NUM Then
+            max_learned_fingers = MAX_ENROLLED_FINGER_NUM
         End If
 
         If max_learned_fingers <= 0 Then
             WriteToLogFile1("exit SaveFingerBufferToFile - no fingers")
             Return FingerSetup.TSaveResult.RES_SAVE_FILE_EXISTS
         End If
-        ReDim WorkersFingerBufArray(max_learned_fingers * 600 - 1)
+        ReDim WorkersFingerBufArray(max_learned_fingers * SIZE_OF_TWORKER_FINGER - 1)
         For i = 0 To max_learned_fingers - 1 Step 1 'FINGER_BUF_SIZE - 1 Step 1
             WorkersFingerBufArray(start_pos_in_array + 0) = WorkersFingerBuf(i).status
             ' Card 1234 is stored as 210 (1234 Mod 256), then 4 (Fix of 4.82), then 0 (Fix of
@@ -558,7 +558,7 @@ Partial Public Module ModuleFiles
             End If
 
             start_pos_in_array = start_pos_in_array + 6
-            For j = 0 To 511 'FINGER_SA_BUF_LEN - 1 Step 1
+            For j = 0 To MAX_LEN_M_SABUF - 1
                 WorkersFingerBufArray(start_pos_in_array) = WorkersFingerBuf(i).m_SAbuf(j)
                 start_pos_in_array = start_pos_in_array + 1
             Next j
@@ -682,8 +682,8 @@ Partial Public Module ModuleFiles
             max_learned_fingers = 0
         End If
 
-        If (max_learned_fingers >= 256) Then
-            max_learned_fingers = 255
+        If (max_learned_fingers >= MAX_ENROLLED_FINGER_NUM) Then
+            max_learned_fingers = MAX_ENROLLED_FINGER_NUM - 1
         End If
 
         ' last_index is the count to store on success; it grows only when a new block is appended.
@@ -740,7 +740,7 @@ Partial Public Module ModuleFiles
                 ' count of 20. A count of 255 gives block 255, and because 259 reaches 256 the
                 ' table is reported full.
                 start_index = Fix((max_learned_fingers + 1) / 5) * 5
-                If (start_index + 4) >= 256 Then
+                If (start_index + 4) >= MAX_ENROLLED_FINGER_NUM Then
                     enrol_res_str = "DB מלא!"
                     Return False 'maximum fingers - need to overwrite
                 End If
@@ -773,14 +773,14 @@ Partial Public Module ModuleFiles
         ' Only two outcomes are set here: 0 when a finger is present, and -5 when the wait ended
         ' because the application is closing.
         If b_finger_on = True Then
-            wait_ms100X = 0     'wait for 1000 ms 
+            wait_ms100X = HMFV_STS_EN_SUCCESS     'wait for 1000 ms 
         Else
-            wait_ms100X = -5    'tell he bring finger before to wait_ms100X
+            wait_ms100X = HMFV_STS_NO_FINGER    'tell he bring finger before to wait_ms100X
         End If
 
 
         Select Case wait_ms100X
-            Case 0
+            Case HMFV_STS_EN_SUCCESS
                 Dim ret_index As Integer
                 Dim poor_quality As Integer = 0
                 ' JBRegisterFinger's result selects the reply: 0 means registered, 1 or more is
@@ -791,7 +791,7 @@ Partial Public Module ModuleFiles
                 If ret_index = 0 Then
                     ' Marking the slot as used is what the free-slot searches above test for. The
                     ' count is raised only on success, so a failed append does not grow the table.
-                    WorkersFingerBuf(start_index).status = 1    'mark it is used
+                    WorkersFingerBuf(start_index).status = STATUS_ACTIVE    'mark it is used
                     If i_card_founded Then
                         str1 = "*** Index: " & start_index.ToString("d4") & ", Card: " & i_card.ToString("d3") & ", " & i_finger.ToString("d2") & "-th finger overwrited ***"
                     Else
@@ -824,27 +824,27 @@ Partial Public Module ModuleFiles
                     ret_ok = False
                 End If
 
-            Case -3
+            Case HMFV_STS_EN_TOOMANY_POORIMG
                 enrol_res_str = "של תמונה לא איכותי 'MAX_POOR_IMAGE_TOLERANCE'"
                 JBShowMessage(enrol_res_str)
 
-            Case -4
+            Case HMFV_STS_EN_TOOMAY_TRIALS
                 enrol_res_str = "(יותר מדי ניסיונות (12 פעמים"
                 JBShowMessage(enrol_res_str)
 
-            Case -1
+            Case HMFV_STS_EN_FAIL
                 enrol_res_str = MSG_HEB_LIMUD_NIHSHAL '"failed to read finger, try to read later please"
                 JBShowMessage(enrol_res_str)
 
-            Case 1
+            Case HMFV_STS_EN_CONTINUE
                 enrol_res_str = "נלחץ 'Stop Getting Image' מקש"
                 JBShowMessage(enrol_res_str)
 
-            Case -5
+            Case HMFV_STS_NO_FINGER
                 enrol_res_str = "אצבע הורמה לפני הזמן" '"user brings finger before test run" 
                 JBShowMessage(enrol_res_str)
 
-            Case -2
+            Case HMFV_STS_EN_NOINIT
 
         End Select
 

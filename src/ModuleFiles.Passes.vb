@@ -341,11 +341,11 @@ do_not_get_server_time:
                         Exit Function
                     End If
                     ' Lines of any other length are skipped silently.
-                    If current_record.Length = NEW_HESKEMEI_AVODA_QUANTITY Then
+                    If current_record.Length = 30 Then
                         current_card_number = Mid(current_record, 6, 4)
                         ' The 30th character is the status; assigning the one-character string to
                         ' a Char keeps that character.
-                        loc_tran_send = Mid(current_record, NEW_HESKEMEI_AVODA_QUANTITY, 1)
+                        loc_tran_send = Mid(current_record, 30, 1)
                         If loc_tran_send <> "B" And loc_tran_send <> "E" Then
                             Continue While
                         End If
@@ -705,19 +705,19 @@ do_not_get_server_time:
         WriteToLogFile1(str_log)
         ' Indexes -1, -2 and -3 all reject the scan with invaliduser.wav.
         Select Case transaction_worker_index
-            Case -2
+            Case ERR_WORKER_NOT_FOUND
                 'user not in groups
                 PlayWavSound("invaliduser.wav")
                 str_log = "return with invaliduser.wav CardPassed"
                 WriteToLogFile1(str_log)
                 Exit Sub
-            Case -1
+            Case ERR_WORKER_FOUND_BUT_DISABLED
                 'user not in groups
                 PlayWavSound("invaliduser.wav")
                 str_log = "return with invaliduser.wav CardPassed"
                 WriteToLogFile1(str_log)
                 Exit Sub
-            Case -3
+            Case ERR_WORKER_ABOVE_50
                 'user not in groups
                 PlayWavSound("invaliduser.wav")
                 str_log = "return with invaliduser.wav CardPassed"
@@ -804,7 +804,7 @@ do_not_get_server_time:
         Public Sub Initialize()
             ReDim zman_bein_shidurim(20)
             ReDim sifriat_netunim_le_shidur(255)
-            ReDim Reserved(99711)
+            ReDim Reserved(MAX_RESERVED_FINGER_SETUP)
         End Sub
 
 
@@ -821,7 +821,7 @@ do_not_get_server_time:
         Dim TFieldFingerSetup As TFingerSetup
         Dim array1() As Byte
         Public Sub initialize()
-            ReDim array1(99999)
+            ReDim array1(LEN_OF_TFINGER_SETUP)
             TFieldFingerSetup.Initialize()
         End Sub
     End Structure

@@ -4,9 +4,7 @@ Imports VB = Microsoft.VisualBasic
 Partial Module ModuleFiles
 	
 	''' <summary>
-	''' Used two ways in McrDecodeWorkingFileLine: as the direction-character code that marks a
-	''' monthly correction line, and as the value written into transaction_special_mode for that
-	''' line.
+	''' The reserved bytes that end each record of fingers2.ini.
 	''' </summary>
 	Private Const MAX_RESERVED_TWORKER_FINGER As Integer = 82
 	''' <summary>
@@ -15,8 +13,7 @@ Partial Module ModuleFiles
 	''' </summary>
 	Public Const SHORT_MIN_YEAR As Integer = 79
 	''' <summary>
-	''' Bit tested against TransacFlag3 on entry and exit lines. Character 0 of a monthly correction
-	''' line also has this value subtracted from it to get the month.
+	''' Bit tested against TransacFlag3 on entry and exit lines.
 	''' </summary>
 	Public Const MASK_PHONE_DIVUAH As Integer = 64 'H40
 ''' <summary>
@@ -50,7 +47,7 @@ Public Sub CHM120SS500ASDK4DemoAPDlg_FillWorkersTransactionsArray()
 	WriteToLogFile1("entered FillWorkersTransactionsArray")
 	' Starts before record 0 so that the first GetNextEnabledWorker call can yield record 0.
 	worker_number = - 1
-	For worker_counter = 0 To 199
+	For worker_counter = 0 To MAX_USED_WORKERS - 1
 		
 		GetNextEnabledWorker(worker_number)
 		If worker_number < 0 Then Exit Sub
@@ -114,7 +111,7 @@ Public Function MCRCardNumberToWorkerIndex(ByVal InpCardNumberWord As Short) As 
 	
     worker_index = - 1
 	
-    For i = 0 To 199
+    For i = 0 To MAX_USED_WORKERS - 1
 		
         If (InpCardNumberWord = GetNumberic(ArrayToString(WorkersTransactionsArray(i).misparey_cartis(0).mispar_cartis, WorkersTransactionsArray(i).misparey_cartis(0).mispar_cartisLen)) Or InpCardNumberWord = GetNumberic(ArrayToString(WorkersTransactionsArray(i).misparey_cartis(1).mispar_cartis, WorkersTransactionsArray(i).misparey_cartis(1).mispar_cartisLen)) Or InpCardNumberWord = GetNumberic(ArrayToString(WorkersTransactionsArray(i).misparey_cartis(2).mispar_cartis, WorkersTransactionsArray(i).misparey_cartis(2).mispar_cartisLen))) Then
 			worker_index = i
@@ -132,7 +129,7 @@ Public Function MCRGetWorkerNumber(ByVal CardNumber As String) As Integer
     Dim code_word As UShort
 	WriteToLogFile1("entered MCRGetWorkerNumber")
 	
-	MCRGetWorkerNumber = - 2
+	MCRGetWorkerNumber = ERR_WORKER_NOT_FOUND
 	code_word = CUShort(GetNumberic(CardNumber))
 	' A value of 0 never reaches the lookup, and the 9999 cap keeps the value within range of the
 	' Short parameter of MCRCardNumberToWorkerIndex.
@@ -164,9 +161,9 @@ Public Function StrToBCDHEX(ByVal Str1 As String) As Byte
 
     word1 = 0
     If Str1(0) >= "A" Then
-        word1 = word1 + ((Asc(Str1(0)) - 65) + 10) * &H10S
+        word1 = word1 + ((Asc(Str1(0)) - 65) + 10) * 16
     Else
-        word1 = word1 + (Asc(Str1(0)) - 48) * &H10S
+        word1 = word1 + (Asc(Str1(0)) - 48) * 16
     End If
 	
     If Str1(1) >= "A" Then
@@ -362,7 +359,7 @@ Public Function McrDecodeWorkingFileLine(ByRef StrArg As String, ByVal b_skip_di
     CopyToArray(CurrentTransact.StrForLine, "")
     CurrentTransact.StrForLineLen = 0
 
-    If (StrArg.Length <> NEW_HESKEMEI_AVODA_QUANTITY) Then
+    If (StrArg.Length <> 30) Then
         Exit Function
     End If
 
@@ -379,14 +376,14 @@ Public Function McrDecodeWorkingFileLine(ByRef StrArg As String, ByVal b_skip_di
     ' Monthly correction line: clock is forced to "01", card comes from indices 1-4, and the month
     ' is the code of index 0 minus 64, so a character code of 67 gives month 3. The date is not
     ' copied on this path; only its separator slots are set.
-    If chr_dir = MAX_RESERVED_TWORKER_FINGER Then
+    If chr_dir = AscW("R"c) Then
 		
         CopyPartOfStringToArray(CurrentTransact.ClockNumber, "01", 0, 0, "01".Length)
         
         CopyPartOfStringToArray(CurrentTransact.CardNumber, StrArg, 1, 0, 4)
         CurrentTransact.CardNumberLen = 4
-        CurrentTransact.month_of_editable_month_result = Asc(StrArg(0)) - MASK_PHONE_DIVUAH
-        CurrentTransact.transaction_special_mode = MAX_RESERVED_TWORKER_FINGER
+        CurrentTransact.month_of_editable_month_result = Asc(StrArg(0)) - 64
+        CurrentTransact.transaction_special_mode = AscW("R"c)
         CurrentTransact.StrDate(2) = AscW("/"c)
         CurrentTransact.StrDate(5) = AscW("/"c)
         worker_number = MCRCheckIfEnabledCard(ArrayToString(CurrentTransact.CardNumber, CurrentTransact.CardNumberLen), b_skip_disabled_worker)
@@ -482,7 +479,7 @@ Public Function McrDecodeWorkingFileLine(ByRef StrArg As String, ByVal b_skip_di
         digit_str2 = ""
         digit_str = Mid(StrArg, 1, 2)
         digit_str2 = digit_str2 + digit_str
-        digit_str = CStr(StrArg(MAX_Reserved_WorkerExtraRec5))
+        digit_str = CStr(StrArg(16))
         digit_str2 = digit_str2 + digit_str
         digit_str = CStr(StrArg(19))
         digit_str2 = digit_str2 + digit_str
@@ -490,7 +487,7 @@ Public Function McrDecodeWorkingFileLine(ByRef StrArg As String, ByVal b_skip_di
         ' 0, so for example ':' (10) is kept while 'A' (17) becomes 0.
         CurrentTransact.AccordingToCalcByte = CSByte(Asc(StrArg(1)) - 48)
 		
-        If CurrentTransact.AccordingToCalcByte < 0 Or CurrentTransact.AccordingToCalcByte > 12 Then
+        If CurrentTransact.AccordingToCalcByte < 0 Or CurrentTransact.AccordingToCalcByte > MAX_COMBO_ACCORDING Then
             CurrentTransact.AccordingToCalcByte = 0
         End If
         

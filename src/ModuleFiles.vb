@@ -289,15 +289,15 @@ Partial Public Module ModuleFiles
     ''' setup file is read; StartFromIniFiles calls it first.
     ''' </summary>
     Public Sub Initialize1()
-        ReDim WorkerCardNumber(200)
-        ReDim WorkerCardNumberWord(200)
-        ReDim WorkerName(200)
-        ReDim gl_thilat_avoda(200)
-        ReDim gl_sium_avoda(200)
-        ReDim WorkerCardNumber2(200)
-        ReDim WorkerCardNumber2Word(200)
-        ReDim WorkerCardNumber3(200)
-        ReDim WorkerCardNumber3Word(200)
+        ReDim WorkerCardNumber(MAX_USED_WORKERS)
+        ReDim WorkerCardNumberWord(MAX_USED_WORKERS)
+        ReDim WorkerName(MAX_USED_WORKERS)
+        ReDim gl_thilat_avoda(MAX_USED_WORKERS)
+        ReDim gl_sium_avoda(MAX_USED_WORKERS)
+        ReDim WorkerCardNumber2(MAX_USED_WORKERS)
+        ReDim WorkerCardNumber2Word(MAX_USED_WORKERS)
+        ReDim WorkerCardNumber3(MAX_USED_WORKERS)
+        ReDim WorkerCardNumber3Word(MAX_USED_WORKERS)
 
         WorkingFilesStructure.Initialize()
 
@@ -327,7 +327,7 @@ Partial Public Module ModuleFiles
         ReDim WorkersTransactionsArray(MAX_USED_WORKERS)
 
         Dim loopc As Integer
-        For loopc = 0 To 199
+        For loopc = 0 To MAX_USED_WORKERS - 1
 
             WorkersTransactionsArray(loopc).Initialize()
 
@@ -335,8 +335,8 @@ Partial Public Module ModuleFiles
         Dim i As Integer
 
         ' 256 finger slots (0 to 255), each of which needs its own Initialize call before use.
-        ReDim WorkersFingerBuf(255)
-        For i = 0 To 255
+        ReDim WorkersFingerBuf(MAX_ENROLLED_FINGER_NUM - 1)
+        For i = 0 To MAX_ENROLLED_FINGER_NUM - 1
             WorkersFingerBuf(i).Initialize()
         Next i
 
