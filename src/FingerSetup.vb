@@ -155,9 +155,9 @@ Public Class FingerSetup
         'for ver 1001
         pos = 289
         ' The stored byte is later used directly as a combo SelectedIndex, so it has to be in 0-8.
-        UnionFingerSetup.TFieldFingerSetup.Learn_SecuLevel = CInt(UnionFingerSetup.array1(pos))
+        UnionFingerSetup.TFieldFingerSetup.Learn_SecuLevel = UnionFingerSetup.array1(pos)
         pos = 290
-        UnionFingerSetup.TFieldFingerSetup.Verify_SecuLevel = CInt(UnionFingerSetup.array1(pos))
+        UnionFingerSetup.TFieldFingerSetup.Verify_SecuLevel = UnionFingerSetup.array1(pos)
         'for ver 1001
 
         pos = 291 'zcf_Reserved
@@ -245,10 +245,8 @@ Public Class FingerSetup
     Public Function SaveFingerSetupToSharedDisk() As TSaveResult
 
         Dim file_path_name_str As String
-        Dim str As String
 
-        str = "entered SaveFingerSetupToSharedDisk"
-        WriteToLogFile1(str)
+        WriteToLogFile1("entered SaveFingerSetupToSharedDisk")
 
         file_path_name_str = ArrayToString(Shared_finger_setup_file_path_name, Shared_finger_setup_file_path_nameLen)
 
@@ -278,10 +276,8 @@ Public Class FingerSetup
         Dim code_lakoahStr As String
         Dim shidurim_lean_hafsaqot_sternum As String
         Dim sifriat_netunim_le_shidur_sternum As String
-        Dim Str As String
 
-        Str = "entered DialogSetup:OnBnClickedOk"
-        WriteToLogFile1(Str)
+        WriteToLogFile1("entered DialogSetup:OnBnClickedOk")
 
         ' A wrong password clears the box and shows a message, and nothing else changes; the form
         ' stays locked either way until the next press.

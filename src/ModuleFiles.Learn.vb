@@ -23,7 +23,7 @@ Partial Public Module ModuleFiles
     ''' </summary>
     Sub ReadLastWorkersTransactionsFromWrkFiles2(ByRef file_name As String, ByVal StartSeek As Integer)
         Dim reader As StreamReader
-        Dim strLine_Renamed As String
+        Dim strLine As String
         Dim ret_ok As Boolean
         Dim file As FileInfo
         Dim fileSize As Long
@@ -43,8 +43,8 @@ Partial Public Module ModuleFiles
             ' a raw byte offset; 0 reads the whole file.
             reader.BaseStream.Seek(StartSeek, SeekOrigin.Begin)
             Do While reader.EndOfStream = False And Not f_do_close_application
-                strLine_Renamed = reader.ReadLine()
-                ret_ok = McrDecodeWorkingFileLine(strLine_Renamed, True, False, True)
+                strLine = reader.ReadLine()
+                ret_ok = McrDecodeWorkingFileLine(strLine, True, False, True)
                 If ret_ok = True Then
                     CheckIfCurrentTransactIsAfterArray()
                 End If
@@ -127,7 +127,6 @@ Partial Public Module ModuleFiles
         Dim days_in_month As Integer
         Dim dt_today As Date
         Dim str_today As String
-        Dim d As Date
         Dim str_i_date As String
         WriteToLogFile1("start ReadLastWorkersTransactionsFromWrkFiles")
 
@@ -139,8 +138,7 @@ Partial Public Module ModuleFiles
         ' previous day is used, so the step also rolls back across a year change.
         If i_today_Day = 1 And Not f_skip_check_1 Then 'first day of month because of year it maybe on start of month
             d1 = DateAdd(DateInterval.Day, -1, dt_today)
-            d = CType(d1, Date)
-            public_globals.From_date = "01\" & d.Month.ToString("d2") & "\" & (d.Year - 2000).ToString("d2")
+            public_globals.From_date = "01\" & d1.Month.ToString("d2") & "\" & (d1.Year - 2000).ToString("d2")
             days_in_month = System.DateTime.DaysInMonth(d1.Year, d1.Month)
             public_globals.To_date = days_in_month.ToString("d2") & "\" & d1.Month.ToString("d2") & "\" & (d1.Year - 2000).ToString("d2")
             ' The previous day passes through a String and back to DateTime before the file is

@@ -163,7 +163,7 @@ do_not_get_server_time:
         str_day = ""
         worker_last_file_name = card_number.ToString
         ' str_day is passed in empty and is the text appended to the file below.
-        PrepareWorkingFileLine(worker_last_file_name, current_date_string, current_time_string, ret_transaction_status, "0"c, CByte(0), str_day)
+        PrepareWorkingFileLine(worker_last_file_name, current_date_string, current_time_string, ret_transaction_status, "0"c, 0, str_day)
 
         b_file_exists = True
         ' Starts from the working file name held in WorkingFilesStructure; GetWorkerFileName then
@@ -209,9 +209,7 @@ do_not_get_server_time:
     Public Function GetFileFromInternet(ByVal Local_FileName As String, ByVal URL_File_Name As String,
                                         ByVal b_WaitForEnd As Boolean, ByRef strHtml As CkString) As Boolean
 
-        Dim str_log As String
-        str_log = "entered GetFileFromInternet"
-        WriteToLogFile1(str_log)
+        WriteToLogFile1("entered GetFileFromInternet")
 
 
         ' Resets the shared download flags before every request.
@@ -267,21 +265,17 @@ do_not_get_server_time:
         Dim Str_params As String
         Dim location_full As String
         Dim location_only As String
-        Dim local_file_name As String
         Dim success As Boolean
         Dim strHtml As Chilkat.CkString
-        Dim str_log As String
         Dim FileDownloaded As Boolean
         Dim url_to_send As String
 
         strHtml = New Chilkat.CkString
-        str_log = "entered SendTransactionHTTP"
-        WriteToLogFile1(str_log)
+        WriteToLogFile1("entered SendTransactionHTTP")
 
         Str_params = "/C?" & UnionFingerSetup.TFieldFingerSetup.code_lakoah.ToString("d4") & "?" & MisparKartis & "?" & Divuah & "?" & str_date & "?" & str_time
         location_only = System.IO.Directory.GetCurrentDirectory()
         location_full = location_only & "\" & "ret_code.txt"
-        local_file_name = location_full
         url_to_send = CentralServerAddress() & Str_params
         success = True
         ' success is passed as b_WaitForEnd.
@@ -302,7 +296,6 @@ do_not_get_server_time:
     Public Function SendTransactionsViaHTTP() As Boolean
 
         Dim transactions_send As Boolean
-        Dim str_log As String
         Dim loc_tran_send As Char
         Dim current_record As String
         Dim loc_succ_send As Boolean
@@ -313,8 +306,7 @@ do_not_get_server_time:
         Dim temp_divuah As Char
         Dim f_file_opened As Boolean
 
-        str_log = "entered SendTransactionsViaHTTP"
-        WriteToLogFile1(str_log)
+        WriteToLogFile1("entered SendTransactionsViaHTTP")
 
         transactions_send = False
         f_file_opened = False
@@ -420,14 +412,12 @@ do_not_get_server_time:
     Public Function GetTimeViaHTTP() As Date
 
         Dim strHtml As Chilkat.CkString
-        Dim str_log As String
         Dim FileDownloaded As Boolean
         Dim str_time As String
         Dim str_date As String
         Dim Str_params As String
         Dim location_only As String
         Dim location_full As String
-        Dim local_file_name As String
         Dim url_to_send As String
         Dim success As Boolean
         Dim txtresult_loc As System.IO.StreamReader
@@ -436,8 +426,7 @@ do_not_get_server_time:
         Dim ex As System.Exception
         Dim all_line As String
 
-        str_log = "entered GetTimeViaHTTP"
-        WriteToLogFile1(str_log)
+        WriteToLogFile1("entered GetTimeViaHTTP")
 
         ' Only a scratch value; it is overwritten below and never returned.
         str_time = EmptyDateTime()
@@ -447,7 +436,6 @@ do_not_get_server_time:
         Str_params = "/C" & UnionFingerSetup.TFieldFingerSetup.code_lakoah.ToString("d4") & "/" & "DATETIME"
         location_only = System.IO.Directory.GetCurrentDirectory()
         location_full = location_only & "\" & "tdtd.txt"
-        local_file_name = location_full
         url_to_send = CentralServerAddress() & Str_params
         success = True
 
@@ -540,10 +528,8 @@ do_not_get_server_time:
     ''' also overwrites the shared file_name_ftp_to_send.
     ''' </summary>
     Public Sub EraseSentToFTPFile(ByVal index_to_send_ftp As Integer)
-        Dim str_log As String
 
-        str_log = "entered EraseSentToFTPFile"
-        WriteToLogFile1(str_log)
+        WriteToLogFile1("entered EraseSentToFTPFile")
 
         GetFileNameFTPToSend(file_name_ftp_to_send, index_to_send_ftp)
         If My.Computer.FileSystem.FileExists(file_name_ftp_to_send) Then
@@ -559,10 +545,8 @@ do_not_get_server_time:
     Public Sub SendTransactionsToServerMerkazi()
         Dim Len_file_sent_to_ftp As Long
         Dim retval_try_send As Boolean
-        Dim str_log As String
         Dim tmpFileInfoFtp As System.IO.FileInfo
-        str_log = "start SendTransactionsToServerMerkazi"
-        WriteToLogFile1(str_log)
+        WriteToLogFile1("start SendTransactionsToServerMerkazi")
         b_was_error = False
         b_in_http_sending = True
         GetFileNameFTPToSend(file_name_ftp_to_send, 0)  'file 0 is the current file
@@ -586,8 +570,7 @@ do_not_get_server_time:
             End If
         End If
 
-        str_log = "end SendTransactionsToServerMerkazi"
-        WriteToLogFile1(str_log)
+        WriteToLogFile1("end SendTransactionsToServerMerkazi")
         b_in_http_sending = False
 
     End Sub
@@ -599,11 +582,9 @@ do_not_get_server_time:
     ''' It is cleared at the end whatever the outcome.
     ''' </summary>
     Public Sub DoSendTransactionsToServerMerkazi()
-        Dim str_log As String
         Dim last_file_to_send As String
 
-        str_log = "start DoSendTransactionsToServerMerkazi"
-        WriteToLogFile1(str_log)
+        WriteToLogFile1("start DoSendTransactionsToServerMerkazi")
 
         SendTransactionsToServerMerkazi()
         b_disable_finger_read = True
@@ -621,8 +602,7 @@ do_not_get_server_time:
         End If
         b_disable_finger_read = False
 
-        str_log = "end DoSendTransactionsToServerMerkazi"
-        WriteToLogFile1(str_log)
+        WriteToLogFile1("end DoSendTransactionsToServerMerkazi")
 
     End Sub
 
@@ -632,13 +612,11 @@ do_not_get_server_time:
     ''' </summary>
     Public Function GetTimeFromInternet() As Date
 
-        Dim str_log As String
         Dim location_only As String
         Dim location_full As String
         Dim DtDResult As Date
 
-        str_log = "start GetTimeFromInternet"
-        WriteToLogFile1(str_log)
+        WriteToLogFile1("start GetTimeFromInternet")
         ' Replaced by the next assignment; whatever GetTimeViaHTTP returns is the result.
         DtDResult = EmptyDateTime()
         b_disable_finger_read = True
@@ -656,8 +634,7 @@ do_not_get_server_time:
 
 
         b_disable_finger_read = False
-        str_log = "end GetTimeFromInternet"
-        WriteToLogFile1(str_log)
+        WriteToLogFile1("end GetTimeFromInternet")
 
         GetTimeFromInternet = DtDResult
         Exit Function
@@ -675,17 +652,14 @@ do_not_get_server_time:
 
         Dim card_number As String
         Dim transaction_worker_index As Integer
-        Dim str_log As String
 
-        str_log = "start CardPassed"
-        WriteToLogFile1(str_log)
+        WriteToLogFile1("start CardPassed")
 
         ' While reading is disabled or b_in_reread_ini_wrk is set, the scan is dropped and nothing
         ' is recorded.
         If b_in_reread_ini_wrk Or b_disable_finger_read Then
             PlayWavSound("Busy.wav")
-            str_log = "return with Busy.wav CardPassed"
-            WriteToLogFile1(str_log)
+            WriteToLogFile1("return with Busy.wav CardPassed")
             Exit Sub
         End If
 
@@ -695,33 +669,28 @@ do_not_get_server_time:
         If card_number = 0 Then
             'wrong ID
             PlayWavSound("WrongID.wav")
-            str_log = "return with WrongID.wav CardPassed"
-            WriteToLogFile1(str_log)
+            WriteToLogFile1("return with WrongID.wav CardPassed")
             Exit Sub
         End If
 
         transaction_worker_index = GetWorkerTransactionsIndexByCardNo(card_number)
-        str_log = "card = " & card_number.ToString() & "worker index = " & transaction_worker_index.ToString()
-        WriteToLogFile1(str_log)
+        WriteToLogFile1("card = " & card_number.ToString() & "worker index = " & transaction_worker_index.ToString())
         ' Indexes -1, -2 and -3 all reject the scan with invaliduser.wav.
         Select Case transaction_worker_index
             Case ERR_WORKER_NOT_FOUND
                 'user not in groups
                 PlayWavSound("invaliduser.wav")
-                str_log = "return with invaliduser.wav CardPassed"
-                WriteToLogFile1(str_log)
+                WriteToLogFile1("return with invaliduser.wav CardPassed")
                 Exit Sub
             Case ERR_WORKER_FOUND_BUT_DISABLED
                 'user not in groups
                 PlayWavSound("invaliduser.wav")
-                str_log = "return with invaliduser.wav CardPassed"
-                WriteToLogFile1(str_log)
+                WriteToLogFile1("return with invaliduser.wav CardPassed")
                 Exit Sub
             Case ERR_WORKER_ABOVE_50
                 'user not in groups
                 PlayWavSound("invaliduser.wav")
-                str_log = "return with invaliduser.wav CardPassed"
-                WriteToLogFile1(str_log)
+                WriteToLogFile1("return with invaliduser.wav CardPassed")
                 Exit Sub
         End Select
 
@@ -756,8 +725,7 @@ do_not_get_server_time:
             count_kriot = UnionFingerSetup.TFieldFingerSetup.haavarot_bein_shidurim
         End If
 
-        str_log = "end CardPassed"
-        WriteToLogFile1(str_log)
+        WriteToLogFile1("end CardPassed")
     End Sub
 
 

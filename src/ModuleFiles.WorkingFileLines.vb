@@ -612,51 +612,51 @@ End Sub
 ''' </summary>
 Public Function CompareDateTime(ByVal sys_time1 As String, ByVal sys_time2 As String) As TDateCompareResult
     WriteToLogFile1("entered CompareDateTime")
-    If (CInt(GetNumberic(Mid(sys_time1, 5, 2))) < CInt(GetNumberic(Mid(sys_time2, 5, 2)))) Then
+    If (GetNumberic(Mid(sys_time1, 5, 2)) < GetNumberic(Mid(sys_time2, 5, 2))) Then
         CompareDateTime = TDateCompareResult.LessThanValue
         Exit Function
-    ElseIf (CInt(GetNumberic(Mid(sys_time1, 5, 2))) > CInt(GetNumberic(Mid(sys_time2, 5, 2)))) Then 
+    ElseIf (GetNumberic(Mid(sys_time1, 5, 2)) > GetNumberic(Mid(sys_time2, 5, 2))) Then 
         CompareDateTime = TDateCompareResult.GreaterThanValue
         Exit Function
     End If
 
-    If (CInt(GetNumberic(Mid(sys_time1, 3, 2))) < CInt(GetNumberic(Mid(sys_time2, 3, 2)))) Then
+    If (GetNumberic(Mid(sys_time1, 3, 2)) < GetNumberic(Mid(sys_time2, 3, 2))) Then
         CompareDateTime = TDateCompareResult.LessThanValue
         Exit Function
-    ElseIf (CInt(GetNumberic(Mid(sys_time1, 3, 2))) > CInt(GetNumberic(Mid(sys_time2, 3, 2)))) Then 
+    ElseIf (GetNumberic(Mid(sys_time1, 3, 2)) > GetNumberic(Mid(sys_time2, 3, 2))) Then 
         CompareDateTime = TDateCompareResult.GreaterThanValue
         Exit Function
     End If
 
-    If (CInt(GetNumberic(Mid(sys_time1, 1, 2))) < CInt(GetNumberic(Mid(sys_time2, 1, 2)))) Then
+    If (GetNumberic(Mid(sys_time1, 1, 2)) < GetNumberic(Mid(sys_time2, 1, 2))) Then
         CompareDateTime = TDateCompareResult.LessThanValue
         Exit Function
-    ElseIf (CInt(GetNumberic(Mid(sys_time1, 1, 2))) > CInt(GetNumberic(Mid(sys_time2, 1, 2)))) Then 
+    ElseIf (GetNumberic(Mid(sys_time1, 1, 2)) > GetNumberic(Mid(sys_time2, 1, 2))) Then 
         CompareDateTime = TDateCompareResult.GreaterThanValue
         Exit Function
     End If
 
 
-    If (CInt(GetNumberic(Mid(sys_time1, 7, 2))) < CInt(GetNumberic(Mid(sys_time2, 7, 2)))) Then
+    If (GetNumberic(Mid(sys_time1, 7, 2)) < GetNumberic(Mid(sys_time2, 7, 2))) Then
         CompareDateTime = TDateCompareResult.LessThanValue
         Exit Function
-    ElseIf (CInt(GetNumberic(Mid(sys_time1, 7, 2))) > CInt(GetNumberic(Mid(sys_time2, 7, 2)))) Then 
+    ElseIf (GetNumberic(Mid(sys_time1, 7, 2)) > GetNumberic(Mid(sys_time2, 7, 2))) Then 
         CompareDateTime = TDateCompareResult.GreaterThanValue
         Exit Function
     End If
 
-    If (CInt(GetNumberic(Mid(sys_time1, 9, 2))) < CInt(GetNumberic(Mid(sys_time2, 9, 2)))) Then
+    If (GetNumberic(Mid(sys_time1, 9, 2)) < GetNumberic(Mid(sys_time2, 9, 2))) Then
         CompareDateTime = TDateCompareResult.LessThanValue
         Exit Function
-    ElseIf (CInt(GetNumberic(Mid(sys_time1, 9, 2))) > CInt(GetNumberic(Mid(sys_time2, 9, 2)))) Then 
+    ElseIf (GetNumberic(Mid(sys_time1, 9, 2)) > GetNumberic(Mid(sys_time2, 9, 2))) Then 
         CompareDateTime = TDateCompareResult.GreaterThanValue
         Exit Function
     End If
 
-    If (CInt(GetNumberic(Mid(sys_time1, 11, 2))) < CInt(GetNumberic(Mid(sys_time2, 11, 2)))) Then
+    If (GetNumberic(Mid(sys_time1, 11, 2)) < GetNumberic(Mid(sys_time2, 11, 2))) Then
         CompareDateTime = TDateCompareResult.LessThanValue
         Exit Function
-    ElseIf (CInt(GetNumberic(Mid(sys_time1, 11, 2))) > CInt(GetNumberic(Mid(sys_time2, 11, 2)))) Then 
+    ElseIf (GetNumberic(Mid(sys_time1, 11, 2)) > GetNumberic(Mid(sys_time2, 11, 2))) Then 
         CompareDateTime = TDateCompareResult.GreaterThanValue
         Exit Function
     End If

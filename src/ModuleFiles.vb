@@ -432,9 +432,7 @@ Partial Public Module ModuleFiles
     ''' last_error and b_was_error.
     ''' </summary>
     Sub ReadJBLog2Ini()
-        Dim FILE_NAME As String = "entered ReadJBLog2Ini"
-
-        WriteToLogFile1(FILE_NAME)
+        WriteToLogFile1("entered ReadJBLog2Ini")
 
         Dim file1_name As String
 
@@ -519,9 +517,7 @@ Partial Public Module ModuleFiles
     End Sub
     Sub UpdateAllCardsGlobalArray()
         Dim IterateWorkingFile As Integer
-        Dim FILE_NAME As String = "entered UpdateAllCardsGlobalArray"
-
-        WriteToLogFile1(FILE_NAME)
+        WriteToLogFile1("entered UpdateAllCardsGlobalArray")
 
 
         For IterateWorkingFile = 1 To 200
@@ -534,9 +530,7 @@ Partial Public Module ModuleFiles
     ''' whatever ReadLocalSetupFile put there.
     ''' </summary>
     Sub ReadSharedSetupFile()
-        Dim FILE_NAME As String = "entered ReadSharedSetupFile"
-
-        WriteToLogFile1(FILE_NAME)
+        WriteToLogFile1("entered ReadSharedSetupFile")
         'SETUP SHARED FILE
 
         Dim oReadStream As System.IO.FileStream
@@ -642,8 +636,7 @@ Partial Public Module ModuleFiles
         ' Clearing the flag here drops any error recorded earlier in the same start-up.
         b_was_error = False
         file2_name = ArrayToString(LocalSetupFilePathName, LocalSetupFilePathNameLen)
-        Dim FILE_NAME As String = "entered ReadLocalSetupFile"
-        WriteToLogFile1(FILE_NAME)
+        WriteToLogFile1("entered ReadLocalSetupFile")
 
         ' The default directory is set first, so every failure path leaves SharedWorkingFilePath
         ' at DEF_WORKING_FILE_PATH.
@@ -693,8 +686,7 @@ Partial Public Module ModuleFiles
     ''' </summary>
     Sub SetPublicSharedPathFileNames()
         Dim SharedWorkingFilePrefix As String
-        Dim FILE_NAME As String = "entered SetPublicSharedPathFileNames"
-        WriteToLogFile1(FILE_NAME)
+        WriteToLogFile1("entered SetPublicSharedPathFileNames")
         SharedWorkingFilePrefix = SharedWorkingFilePath
         ' Each name must fit the 256-byte buffer and its length must fit in a Byte; because
         ' CopyToArray does not clear the buffer, only the stored length marks where the name ends.
@@ -721,9 +713,7 @@ Partial Public Module ModuleFiles
     ''' </summary>
     Sub StartFromIniFiles()
 
-        Dim FILE_NAME As String = "entered StartFromIniFiles"
-
-        WriteToLogFile1(FILE_NAME)
+        WriteToLogFile1("entered StartFromIniFiles")
 
         last_error = ""
         b_was_error = False
@@ -755,8 +745,7 @@ Partial Public Module ModuleFiles
     ''' Resets worker slots 0 to MAX_USED_WORKERS - 1 to an empty state.
     ''' </summary>
     Sub CHM120SS500ASDK4DemoAPDlg_ClearWorkersTransactionsArray()
-        Dim FILE_NAME As String = "entered ClearWorkersTransactionsArray"
-        WriteToLogFile1(FILE_NAME)
+        WriteToLogFile1("entered ClearWorkersTransactionsArray")
 
         Dim a As Integer
 
@@ -788,9 +777,7 @@ Partial Public Module ModuleFiles
     ''' there is none; pass -1 to start at worker 0.
     ''' </summary>
     Sub GetNextEnabledWorker(ByRef inp_index_worker As Integer)
-        Dim FILE_NAME As String = "entered GetNextWorker"
-
-        WriteToLogFile1(FILE_NAME)
+        WriteToLogFile1("entered GetNextWorker")
         Dim b_enabled As Integer
         ' The loop also stops when f_do_close_application is set, giving -1. An index already at
         ' MAX_USED_WORKERS gives -1 at once; otherwise the last worker checked is 200.
