@@ -174,23 +174,23 @@ Public Class FingerSetup
     ''' </summary>
     Public Sub FingerSetupToFormControls()
 
-        Dim shidurim_lean_dqot_sternum As String
-        Dim shidurim_lean_hafsaqot_sternum As String
-        Dim sifriat_netunim_le_shidur_sternum As String
+        Dim zman_bein_shidurim_str As String
+        Dim haavarot_bein_shidurim_str As String
+        Dim sifriat_netunim_le_shidur_str As String
 
         TextBoxCodLakoah.Text = CStr(UnionFingerSetup.TFieldFingerSetup.code_lakoah)
         CheckBoxSendToServer.Checked = (UnionFingerSetup.TFieldFingerSetup.b_send_to_server_merkazi <> 0)
 
-        shidurim_lean_dqot_sternum = ArrayToString(UnionFingerSetup.TFieldFingerSetup.zman_bein_shidurim, UnionFingerSetup.TFieldFingerSetup.zman_bein_shidurimLen)
-        TextBoxEDIT_ZMAN_BEIN_SHIDURIM.Text = shidurim_lean_dqot_sternum
+        zman_bein_shidurim_str = ArrayToString(UnionFingerSetup.TFieldFingerSetup.zman_bein_shidurim, UnionFingerSetup.TFieldFingerSetup.zman_bein_shidurimLen)
+        TextBoxEDIT_ZMAN_BEIN_SHIDURIM.Text = zman_bein_shidurim_str
 
-        shidurim_lean_hafsaqot_sternum = CStr(UnionFingerSetup.TFieldFingerSetup.haavarot_bein_shidurim)
-        TextBoxEDIT_HAAVAROT_BEIN_SHIDURIM.Text = shidurim_lean_hafsaqot_sternum
+        haavarot_bein_shidurim_str = CStr(UnionFingerSetup.TFieldFingerSetup.haavarot_bein_shidurim)
+        TextBoxEDIT_HAAVAROT_BEIN_SHIDURIM.Text = haavarot_bein_shidurim_str
 
         CheckBoxGetTimeFromJBServer.Checked = (UnionFingerSetup.TFieldFingerSetup.b_get_time_from_server <> 0)
-        sifriat_netunim_le_shidur_sternum = ArrayToString(UnionFingerSetup.TFieldFingerSetup.sifriat_netunim_le_shidur, UnionFingerSetup.TFieldFingerSetup.sifriat_netunim_le_shidurLen)
+        sifriat_netunim_le_shidur_str = ArrayToString(UnionFingerSetup.TFieldFingerSetup.sifriat_netunim_le_shidur, UnionFingerSetup.TFieldFingerSetup.sifriat_netunim_le_shidurLen)
 
-        TextBoxEDIT_SIFRIAT_NETUNIM_LE_SHIDUR.Text = sifriat_netunim_le_shidur_sternum
+        TextBoxEDIT_SIFRIAT_NETUNIM_LE_SHIDUR.Text = sifriat_netunim_le_shidur_str
 
         ' The combo boxes hold nine items, so a level outside -1 to 8 makes SelectedIndex throw
         ' ArgumentOutOfRangeException.
@@ -274,8 +274,8 @@ Public Class FingerSetup
 
         Dim res As TSaveResult
         Dim code_lakoahStr As String
-        Dim shidurim_lean_hafsaqot_sternum As String
-        Dim sifriat_netunim_le_shidur_sternum As String
+        Dim haavarot_bein_shidurim_str As String
+        Dim sifriat_netunim_le_shidur_str As String
 
         WriteToLogFile1("entered DialogSetup:OnBnClickedOk")
 
@@ -349,13 +349,13 @@ Public Class FingerSetup
         ' settings are saved.
         count_from_last_shidur = CInt(Val(TextBoxEDIT_ZMAN_BEIN_SHIDURIM.Text))
 
-        shidurim_lean_hafsaqot_sternum = TextBoxEDIT_HAAVAROT_BEIN_SHIDURIM.Text
-        UnionFingerSetup.TFieldFingerSetup.haavarot_bein_shidurim = CInt(Val(shidurim_lean_hafsaqot_sternum))
+        haavarot_bein_shidurim_str = TextBoxEDIT_HAAVAROT_BEIN_SHIDURIM.Text
+        UnionFingerSetup.TFieldFingerSetup.haavarot_bein_shidurim = CInt(Val(haavarot_bein_shidurim_str))
 
-        sifriat_netunim_le_shidur_sternum = TextBoxEDIT_SIFRIAT_NETUNIM_LE_SHIDUR.Text
+        sifriat_netunim_le_shidur_str = TextBoxEDIT_SIFRIAT_NETUNIM_LE_SHIDUR.Text
 
-        CopyToArray(UnionFingerSetup.TFieldFingerSetup.sifriat_netunim_le_shidur, sifriat_netunim_le_shidur_sternum)
-        UnionFingerSetup.TFieldFingerSetup.sifriat_netunim_le_shidurLen = CByte(sifriat_netunim_le_shidur_sternum.Length)
+        CopyToArray(UnionFingerSetup.TFieldFingerSetup.sifriat_netunim_le_shidur, sifriat_netunim_le_shidur_str)
+        UnionFingerSetup.TFieldFingerSetup.sifriat_netunim_le_shidurLen = CByte(sifriat_netunim_le_shidur_str.Length)
 
         If CheckBoxGetTimeFromJBServer.Checked Then
             UnionFingerSetup.TFieldFingerSetup.b_get_time_from_server = &HFF
@@ -370,8 +370,8 @@ Public Class FingerSetup
         ' non-empty path, and CreateDirectory does nothing when the folder is already there.
         If My.Computer.FileSystem.FileExists(ArrayToString(UnionFingerSetup.TFieldFingerSetup.sifriat_netunim_le_shidur, UnionFingerSetup.TFieldFingerSetup.sifriat_netunim_le_shidurLen)) = False _
         AndAlso UnionFingerSetup.TFieldFingerSetup.sifriat_netunim_le_shidurLen > 0 Then
-            sifriat_netunim_le_shidur_sternum = ArrayToString(UnionFingerSetup.TFieldFingerSetup.sifriat_netunim_le_shidur, UnionFingerSetup.TFieldFingerSetup.sifriat_netunim_le_shidurLen)
-            My.Computer.FileSystem.CreateDirectory(sifriat_netunim_le_shidur_sternum)
+            sifriat_netunim_le_shidur_str = ArrayToString(UnionFingerSetup.TFieldFingerSetup.sifriat_netunim_le_shidur, UnionFingerSetup.TFieldFingerSetup.sifriat_netunim_le_shidurLen)
+            My.Computer.FileSystem.CreateDirectory(sifriat_netunim_le_shidur_str)
         End If
 #If True Then
         res = SaveFingerSetupToSharedDisk()

@@ -28,15 +28,15 @@ Partial Public Module ModuleFiles
     ''' <summary>
     ''' Runs at most one command per call: it does nothing unless the command file exists, then
     ''' clears the old result, reads and deletes the command, and dispatches on the parsed command.
-    ''' Each reply goes through WriteFingerResult. Where a code is added, it is the command's
-    ''' lastSysTime plus "-" and a three-digit code: 000 learn ok, 001 start-enroll failed, 002
+    ''' Each reply goes through WriteFingerResult. Where a code is added, it is the command's first
+    ''' line plus "-" and a three-digit code: 000 learn ok, 001 start-enroll failed, 002
     ''' learn failed, 003/004/005 fingerprint file open/read/close failure, 006 verify failed, 007
     ''' verify ok.
     ''' </summary>
     Public Sub ReadExecuteFingerCmd()
         Dim ResStr As String
         Dim command As cmd1
-        Dim SysTime, lastSysTime As String
+        Dim buf_read_from_finger_cmd_line1, buf_read_from_finger_cmd_line2 As String
         Dim msg_heb As String
         Dim res As Boolean
         Dim worker_finger_index As Integer
@@ -44,16 +44,16 @@ Partial Public Module ModuleFiles
         Dim res_code As Integer
         Dim msg_heb_sub As String
         Dim quality As String
-        Dim msgtime As String
+        Dim start_enroll_error As String
 
         WriteToLogFile1("start ReadExecuteFingerCmd")
         res_code = 0
         worker_index = 0
         worker_finger_index = 0
         msg_heb_sub = ""
-        SysTime = ""
-        lastSysTime = ""
-        msgtime = ""
+        buf_read_from_finger_cmd_line2 = ""
+        buf_read_from_finger_cmd_line1 = ""
+        start_enroll_error = ""
         quality = ""
         'Erase result.lst and cmd.lst files
         Dim full_file_path As String
@@ -66,7 +66,7 @@ Partial Public Module ModuleFiles
             ' The previous result is erased before the new command is read, so the other program
             ' never sees a reply from an earlier command.
             EraseResultFile()
-            ReadFingerCmd(lastSysTime, SysTime)
+            ReadFingerCmd(buf_read_from_finger_cmd_line1, buf_read_from_finger_cmd_line2)
             ' On a read error the command file is left in place and nothing is executed or
             ' written.
             If b_was_error Then
@@ -77,7 +77,7 @@ Partial Public Module ModuleFiles
             ' The command file is deleted before the command runs, so a later call does not find
             ' the same command and execute it again.
             EraseCmdFile()
-            command = AnalyzeFingerCmd(worker_index, worker_finger_index, lastSysTime, SysTime)
+            command = AnalyzeFingerCmd(worker_index, worker_finger_index, buf_read_from_finger_cmd_line1, buf_read_from_finger_cmd_line2)
             Select Case command
 
                 Case cmd1.CMD_GET_STATUS
@@ -85,7 +85,7 @@ Partial Public Module ModuleFiles
                     ' Fixed status reply; it ignores the reader's state and always writes the same
                     ' text with an empty second field.
                     ResStr = "1,1.04"
-                    WriteFingerResult(lastSysTime, SysTime, ResStr, "")
+                    WriteFingerResult(buf_read_from_finger_cmd_line1, buf_read_from_finger_cmd_line2, ResStr, "")
                 Case cmd1.CMD_END_LEARN
                     timer_skip_2_minutes = 0
                 Case cmd1.CMD_STOP_AUTO_VERIFY
@@ -98,8 +98,8 @@ Partial Public Module ModuleFiles
                     count_start_auto_verify = 0
                 Case cmd1.CMD_REFRESH
                     refresh1FromC()
-                    msg_heb = lastSysTime
-                    Call WriteFingerResult(msg_heb, SysTime, "", "")
+                    msg_heb = buf_read_from_finger_cmd_line1
+                    Call WriteFingerResult(msg_heb, buf_read_from_finger_cmd_line2, "", "")
                 Case cmd1.CMD_RECREATE_ENROLL_FILE    'REGISTER
                     ' Auto-verify stays off while the fingerprint buffer is reset and saved back
                     ' to the file; every save outcome writes its own message and turns auto-verify
@@ -110,16 +110,16 @@ Partial Public Module ModuleFiles
                     SaveResult = SaveFingerBufferToFile()
                     Select Case SaveResult
                         Case FingerSetup.TSaveResult.RES_SAVE_SUCCESS
-                            WriteFingerResult(lastSysTime, SysTime, "RECREATE_ENROLL_FILE הצליח", "")
+                            WriteFingerResult(buf_read_from_finger_cmd_line1, buf_read_from_finger_cmd_line2, "RECREATE_ENROLL_FILE הצליח", "")
                             b_auto_verify = True
                         Case FingerSetup.TSaveResult.RES_OPEN_SAVE_FILE_FAILED
-                            WriteFingerResult(lastSysTime, SysTime, "RECREATE_ENROLL_FILE RES_OPEN_SAVE_FILE_FAILED נכשל", "")
+                            WriteFingerResult(buf_read_from_finger_cmd_line1, buf_read_from_finger_cmd_line2, "RECREATE_ENROLL_FILE RES_OPEN_SAVE_FILE_FAILED נכשל", "")
                             b_auto_verify = True
                         Case FingerSetup.TSaveResult.RES_WRITE_FILE_ERROR
-                            WriteFingerResult(lastSysTime, SysTime, "RECREATE_ENROLL_FILE RES_WRITE_FILE_ERROR נכשל", "")
+                            WriteFingerResult(buf_read_from_finger_cmd_line1, buf_read_from_finger_cmd_line2, "RECREATE_ENROLL_FILE RES_WRITE_FILE_ERROR נכשל", "")
                             b_auto_verify = True
                         Case FingerSetup.TSaveResult.RES_CLOSE_SAVE_FILE_ERROR
-                            WriteFingerResult(lastSysTime, SysTime, "RECREATE_ENROLL_FILE RES_CLOSE_SAVE_FILE_ERROR נכשל", "")
+                            WriteFingerResult(buf_read_from_finger_cmd_line1, buf_read_from_finger_cmd_line2, "RECREATE_ENROLL_FILE RES_CLOSE_SAVE_FILE_ERROR נכשל", "")
                             b_auto_verify = True
 
                     End Select
@@ -139,12 +139,12 @@ Partial Public Module ModuleFiles
                     ' current contents rather than on whatever is in memory.
                     Select Case ReadFingerBufferFromFile()
                         Case TLoadResult.RES_LOAD_SUCCESS
-                            If DoStartEnroll(msgtime, False) = False Then
+                            If DoStartEnroll(start_enroll_error, False) = False Then
 
-                                ' Example: with lastSysTime "A12" this gives "A12-001";
+                                ' Example: with the command line "A12" this gives "A12-001";
                                 ' ToString("D3") pads the code to three digits.
-                                msg_heb = lastSysTime + "-" + ERROR_CODE_START_ENROLL_NIHSHAL.ToString("D3")
-                                Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_START_ENROLL_NIHSHAL, msgtime)
+                                msg_heb = buf_read_from_finger_cmd_line1 + "-" + ERROR_CODE_START_ENROLL_NIHSHAL.ToString("D3")
+                                Call WriteFingerResult(msg_heb, buf_read_from_finger_cmd_line2, MSG_HEB_START_ENROLL_NIHSHAL, start_enroll_error)
                                 b_auto_verify = True
                                 Exit Select
 
@@ -152,7 +152,7 @@ Partial Public Module ModuleFiles
                             msg_heb_sub = ""
                             ' DoLEARN fills msg_heb_sub with detail text that becomes the fourth
                             ' field of the result in both the success and the failure branch.
-                            If DoLEARN(msg_heb_sub, SysTime) = True Then
+                            If DoLEARN(msg_heb_sub, buf_read_from_finger_cmd_line2) = True Then
 
                                 Dim SaveResult As FingerSetup.TSaveResult
                                 ' On success the updated buffer is written back to the fingerprint
@@ -161,35 +161,35 @@ Partial Public Module ModuleFiles
                                 SaveResult = SaveFingerBufferToFile()
 
                                 If SaveResult = FingerSetup.TSaveResult.RES_SAVE_SUCCESS Then
-                                    msg_heb = lastSysTime + "-" + ERROR_CODE_LIMUD_HITSLIAH.ToString("D3")
-                                    Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_LIMUD_HITSLIAH, msg_heb_sub)
+                                    msg_heb = buf_read_from_finger_cmd_line1 + "-" + ERROR_CODE_LIMUD_HITSLIAH.ToString("D3")
+                                    Call WriteFingerResult(msg_heb, buf_read_from_finger_cmd_line2, MSG_HEB_LIMUD_HITSLIAH, msg_heb_sub)
                                     Call PlayWavSound("done.wav")
                                 Else
-                                    msg_heb = lastSysTime + "-" + ERROR_CODE_LIMUD_NIHSHAL.ToString("D3")
-                                    Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_LIMUD_NIHSHAL, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
+                                    msg_heb = buf_read_from_finger_cmd_line1 + "-" + ERROR_CODE_LIMUD_NIHSHAL.ToString("D3")
+                                    Call WriteFingerResult(msg_heb, buf_read_from_finger_cmd_line2, MSG_HEB_LIMUD_NIHSHAL, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
                                 End If
 
                             Else
-                                msg_heb = lastSysTime + "-" + ERROR_CODE_LIMUD_NIHSHAL.ToString("D3")
-                                Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_LIMUD_NIHSHAL, msg_heb_sub)
+                                msg_heb = buf_read_from_finger_cmd_line1 + "-" + ERROR_CODE_LIMUD_NIHSHAL.ToString("D3")
+                                Call WriteFingerResult(msg_heb, buf_read_from_finger_cmd_line2, MSG_HEB_LIMUD_NIHSHAL, msg_heb_sub)
 
                             End If
                             b_auto_verify = True
                         Case TLoadResult.RES_OPEN_LOAD_FILE_FAILED
-                            msg_heb = lastSysTime + "-" + ERROR_CODE_TEINAT_KOVETS_NIHSHELA.ToString("d3")
+                            msg_heb = buf_read_from_finger_cmd_line1 + "-" + ERROR_CODE_TEINAT_KOVETS_NIHSHELA.ToString("d3")
                             ' For load failures the detail field carries the fingerprint file
                             ' path, so the reader of the result can see which file failed.
-                            Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_TEINAT_KOVETS_NIHSHELA, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
+                            Call WriteFingerResult(msg_heb, buf_read_from_finger_cmd_line2, MSG_HEB_TEINAT_KOVETS_NIHSHELA, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
                             b_auto_verify = True
 
                         Case TLoadResult.RES_READ_FILE_ERROR
-                            msg_heb = lastSysTime + "-" + ERROR_CODE_KRIAT_KOVETS_NIHSHELA.ToString("d3")
-                            Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_KRIAT_KOVETS_NIHSHELA, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
+                            msg_heb = buf_read_from_finger_cmd_line1 + "-" + ERROR_CODE_KRIAT_KOVETS_NIHSHELA.ToString("d3")
+                            Call WriteFingerResult(msg_heb, buf_read_from_finger_cmd_line2, MSG_HEB_KRIAT_KOVETS_NIHSHELA, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
                             b_auto_verify = True
 
                         Case TLoadResult.RES_CLOSE_LOAD_FILE_ERROR
-                            msg_heb = lastSysTime + "-" + ERROR_CODE_SGIRAT_KOVETS_NIHSHELA.ToString("d3")
-                            Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_SGIRAT_KOVETS_NIHSHELA, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
+                            msg_heb = buf_read_from_finger_cmd_line1 + "-" + ERROR_CODE_SGIRAT_KOVETS_NIHSHELA.ToString("d3")
+                            Call WriteFingerResult(msg_heb, buf_read_from_finger_cmd_line2, MSG_HEB_SGIRAT_KOVETS_NIHSHELA, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
                             b_auto_verify = True
                     End Select
                     b_auto_verify = True
@@ -205,32 +205,32 @@ Partial Public Module ModuleFiles
                         Case TLoadResult.RES_LOAD_SUCCESS
                             res = Form1.JBDoVerify(quality, False, res_code, False, False)
                             If res = False Then
-                                msg_heb = lastSysTime + "-" + ERROR_CODE_BDIKA_NIHSHELA.ToString("d3")
+                                msg_heb = buf_read_from_finger_cmd_line1 + "-" + ERROR_CODE_BDIKA_NIHSHELA.ToString("d3")
                                 ' The detail field is "Q", the status progress bar value padded to
                                 ' three digits, a space, and the quality text from JBDoVerify; a
                                 ' value of 85 gives "Q085 " followed by the quality.
-                                Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_BDIKA_NIHSHELA, "Q" + FormStatus.StatusProgressBar.Value.ToString("d3") + " " + quality)
+                                Call WriteFingerResult(msg_heb, buf_read_from_finger_cmd_line2, MSG_HEB_BDIKA_NIHSHELA, "Q" + FormStatus.StatusProgressBar.Value.ToString("d3") + " " + quality)
 
                             Else
-                                msg_heb = lastSysTime + "-" + ERROR_CODE_BDIKA_HITSLIHA.ToString("d3")
-                                Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_BDIKA_HITSLIHA, "Q" + FormStatus.StatusProgressBar.Value.ToString("d3") + " " + quality)
+                                msg_heb = buf_read_from_finger_cmd_line1 + "-" + ERROR_CODE_BDIKA_HITSLIHA.ToString("d3")
+                                Call WriteFingerResult(msg_heb, buf_read_from_finger_cmd_line2, MSG_HEB_BDIKA_HITSLIHA, "Q" + FormStatus.StatusProgressBar.Value.ToString("d3") + " " + quality)
 
                             End If
                             b_auto_verify = True
 
                         Case TLoadResult.RES_OPEN_LOAD_FILE_FAILED
-                            msg_heb = lastSysTime + "-" + ERROR_CODE_TEINAT_KOVETS_NIHSHELA.ToString("d3")
-                            Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_TEINAT_KOVETS_NIHSHELA, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
+                            msg_heb = buf_read_from_finger_cmd_line1 + "-" + ERROR_CODE_TEINAT_KOVETS_NIHSHELA.ToString("d3")
+                            Call WriteFingerResult(msg_heb, buf_read_from_finger_cmd_line2, MSG_HEB_TEINAT_KOVETS_NIHSHELA, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
                             b_auto_verify = True
 
                         Case TLoadResult.RES_READ_FILE_ERROR
-                            msg_heb = lastSysTime + "-" + ERROR_CODE_KRIAT_KOVETS_NIHSHELA.ToString("d3")
-                            Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_KRIAT_KOVETS_NIHSHELA, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
+                            msg_heb = buf_read_from_finger_cmd_line1 + "-" + ERROR_CODE_KRIAT_KOVETS_NIHSHELA.ToString("d3")
+                            Call WriteFingerResult(msg_heb, buf_read_from_finger_cmd_line2, MSG_HEB_KRIAT_KOVETS_NIHSHELA, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
                             b_auto_verify = True
 
                         Case TLoadResult.RES_CLOSE_LOAD_FILE_ERROR
-                            msg_heb = lastSysTime + "-" + ERROR_CODE_SGIRAT_KOVETS_NIHSHELA.ToString("d3")
-                            Call WriteFingerResult(msg_heb, SysTime, MSG_HEB_SGIRAT_KOVETS_NIHSHELA, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
+                            msg_heb = buf_read_from_finger_cmd_line1 + "-" + ERROR_CODE_SGIRAT_KOVETS_NIHSHELA.ToString("d3")
+                            Call WriteFingerResult(msg_heb, buf_read_from_finger_cmd_line2, MSG_HEB_SGIRAT_KOVETS_NIHSHELA, ArrayToString(Shared_enroll_FilePathName, Shared_enroll_FilePathNameLen))
                             b_auto_verify = True
                     End Select
                     b_auto_verify = True
@@ -327,8 +327,8 @@ Partial Public Module ModuleFiles
         If b_in_reread_ini_wrk = False Then
             b_in_reread_ini_wrk = True
             StartFromIniFiles()
-            CHM120SS500ASDK4DemoAPDlg_ClearWorkersTransactionsArray()
-            CHM120SS500ASDK4DemoAPDlg_FillWorkersTransactionsArray()
+            ClearWorkersTransactionsArray()
+            FillWorkersTransactionsArray()
             ReadLastWorkersTransactionsFromWrkFiles(False, 0)
             Dim res1 As TLoadResult
 

@@ -165,7 +165,7 @@ Partial Public Module ModuleFiles
     ''' reloads the ini settings, clears and refills the transactions array, and reads the working
     ''' files from offset 0 with the first-of-month check enabled.
     ''' </summary>
-    Sub CHM120SS500ASDK4DemoAPDlg_CHM120SS500ASDK4DemoAPDlg_CTrayDialog()
+    Sub ReloadIniAndWorkingFiles()
         WriteToLogFile1("entered CHM120SS500ASDK4DemoAPDlg")
         count_skip_auto_verify = 0
         timer_skip_2_minutes = 0
@@ -174,9 +174,9 @@ Partial Public Module ModuleFiles
 
         StartFromIniFiles()
 
-        CHM120SS500ASDK4DemoAPDlg_ClearWorkersTransactionsArray()
+        ClearWorkersTransactionsArray()
 
-        CHM120SS500ASDK4DemoAPDlg_FillWorkersTransactionsArray()
+        FillWorkersTransactionsArray()
 
         ReadLastWorkersTransactionsFromWrkFiles(False, 0)
 
@@ -276,7 +276,7 @@ Partial Public Module ModuleFiles
     ''' </summary>
     Sub InitInstance1()
         Dim res As TLoadResult
-        CHM120SS500ASDK4DemoAPDlg_CHM120SS500ASDK4DemoAPDlg_CTrayDialog()
+        ReloadIniAndWorkingFiles()
 
         res = FingerSetupLoadFromFile()
         FingerSetup.FingerSetupToFormControls()
@@ -870,9 +870,9 @@ Partial Public Module ModuleFiles
 
             StartFromIniFiles()
 
-            CHM120SS500ASDK4DemoAPDlg_ClearWorkersTransactionsArray()
+            ClearWorkersTransactionsArray()
 
-            CHM120SS500ASDK4DemoAPDlg_FillWorkersTransactionsArray()
+            FillWorkersTransactionsArray()
 
             ReadLastWorkersTransactionsFromWrkFiles(False, 0)
 

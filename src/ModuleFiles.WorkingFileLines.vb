@@ -40,7 +40,7 @@ Partial Module ModuleFiles
 ''' updating worker_number. A negative value ends the fill early, leaving the remaining slots as
 ''' they were.
 ''' </summary>
-Public Sub CHM120SS500ASDK4DemoAPDlg_FillWorkersTransactionsArray()
+Public Sub FillWorkersTransactionsArray()
 	'public function
 	Dim worker_number As Integer
 	Dim worker_counter As Integer

@@ -744,7 +744,7 @@ Partial Public Module ModuleFiles
     ''' <summary>
     ''' Resets worker slots 0 to MAX_USED_WORKERS - 1 to an empty state.
     ''' </summary>
-    Sub CHM120SS500ASDK4DemoAPDlg_ClearWorkersTransactionsArray()
+    Sub ClearWorkersTransactionsArray()
         WriteToLogFile1("entered ClearWorkersTransactionsArray")
 
         Dim a As Integer
