@@ -1,6 +1,6 @@
 Imports AxMSFlexGridLib
 Imports System.Drawing.Color
-Imports ChilkatDotNet2
+Imports Chilkat
 Imports System.Drawing.Printing
 
 Public Class FormStatus

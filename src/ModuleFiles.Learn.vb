@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Runtime.InteropServices
 Imports System.Security.Cryptography
 Imports System.Timers
-Imports ChilkatDotNet2
+Imports Chilkat
 
 Partial Public Module ModuleFiles
 
