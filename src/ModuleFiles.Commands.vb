@@ -518,12 +518,12 @@ Partial Public Module ModuleFiles
         End If
     End Function
     Public Function SecondsBetween(ByVal Date1 As Date, ByVal Date2 As Date) As Double
-        Dim DayDiff As Double
+        Dim HourDiff As Double
         WriteToLogFile1("entered SecondsBetween")
         ' Hour difference used only as a cut-off: when Date2 is more than one hour after Date1,
         ' the fixed constant below is returned instead of a seconds count.
-        DayDiff = DateAndTime.DateDiff(DateInterval.Hour, Date1, Date2, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
-        If DayDiff > 1 Then
+        HourDiff = DateAndTime.DateDiff(DateInterval.Hour, Date1, Date2, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+        If HourDiff > 1 Then
             SecondsBetween = 99999
             Exit Function
         End If

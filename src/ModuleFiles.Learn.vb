@@ -652,7 +652,7 @@ Partial Public Module ModuleFiles
     Function DoLEARN(ByRef enrol_res_str As String, ByRef buf_read_from_finger_cmd_line2 As String) As Boolean
         Dim i_card, i_finger As Integer
         Dim ret_ok As Boolean
-        Dim wait_ms100X As Integer
+        Dim enroll_status As Integer
 
         Dim index_i, j As Integer
 
@@ -771,13 +771,13 @@ Partial Public Module ModuleFiles
         ' Only two outcomes are set here: 0 when a finger is present, and -5 when the wait ended
         ' because the application is closing.
         If b_finger_on = True Then
-            wait_ms100X = HMFV_STS_EN_SUCCESS     'wait for 1000 ms 
+            enroll_status = HMFV_STS_EN_SUCCESS     'wait for 1000 ms 
         Else
-            wait_ms100X = HMFV_STS_NO_FINGER    'tell he bring finger before to wait_ms100X
+            enroll_status = HMFV_STS_NO_FINGER    'tell he bring finger before
         End If
 
 
-        Select Case wait_ms100X
+        Select Case enroll_status
             Case HMFV_STS_EN_SUCCESS
                 Dim ret_index As Integer
                 Dim poor_quality As Integer = 0

@@ -25,25 +25,25 @@ Partial Module ModuleFiles
 
 
         Dim D_current_time As Date
-        Dim B_ns_compare_date_time_result As TDateCompareResult
+        Dim compare_date_result As TDateCompareResult
         Dim ret_transaction_status As Char
         Dim current_date_time_string As String
         Dim current_server_date_time_string As String
         Dim b_update_local_time As Byte
         Dim server_update_date_time As String
         Dim dbl_result As String
-        Dim SNS_compare_date_time_result As TDateCompareResult
+        Dim next_day_compare_result As TDateCompareResult
         Dim previous_date_time As Date
 
         Dim dbl_HoursBetweenTransactions As Double
         Dim current_date_string As String
         Dim current_time_string As String
-        Dim str_day As String
-        Dim worker_last_file_name As String
+        Dim working_file_line As String
+        Dim card_number_str As String
 
-        Dim FoundIt As Long
+        Dim working_file_size As Long
         Dim b_file_exists As Boolean
-        Dim updated_file_record As String
+        Dim working_file_name As String
 
 
         ' A zero card or negative index returns at once: nothing is written, no sound is played
@@ -73,8 +73,8 @@ Partial Module ModuleFiles
             b_update_local_time = True
         Else
             ' On the same day, CompareDateDay against the last server stamp picks the case below.
-            B_ns_compare_date_time_result = CompareDateDay(current_date_time_string, server_update_date_time)
-            Select Case B_ns_compare_date_time_result
+            compare_date_result = CompareDateDay(current_date_time_string, server_update_date_time)
+            Select Case compare_date_result
                 Case TDateCompareResult.LessThanValue   'today without files - update
                     b_update_local_time = True
                 Case TDateCompareResult.EqualsValue 'today with files
@@ -117,11 +117,11 @@ Partial Module ModuleFiles
         End If
 do_not_get_server_time:
         'compare to finger data
-        B_ns_compare_date_time_result = CompareDateDay(current_date_time_string, WorkersTransactionsArray(transaction_worker_index).last_entry_exit_date_time)
+        compare_date_result = CompareDateDay(current_date_time_string, WorkersTransactionsArray(transaction_worker_index).last_entry_exit_date_time)
         ' Compares the scan with the worker's last stamp. LessThanValue gives B, EqualsValue
         ' toggles from the last status, and GreaterThanValue allows a toggle only across one
         ' midnight.
-        Select Case B_ns_compare_date_time_result
+        Select Case compare_date_result
             Case TDateCompareResult.LessThanValue   'today without data
                 ret_transaction_status = "B"
             ' Same day: after an entry this scan is an exit, otherwise it is a new entry.
@@ -137,8 +137,8 @@ do_not_get_server_time:
                 previous_date_time = DateAdd(DateInterval.Day, 1, CDate(Mid(WorkersTransactionsArray(transaction_worker_index).last_entry_exit_date_time, 1, 2) & "/" & Mid(WorkersTransactionsArray(transaction_worker_index).last_entry_exit_date_time, 3, 2) & "/" & Mid(WorkersTransactionsArray(transaction_worker_index).last_entry_exit_date_time, 5, 2)))
                 ' Only a scan falling on the day right after the last record can toggle. Any later
                 ' day leaves the default B.
-                SNS_compare_date_time_result = CompareDateDay(current_date_time_string, previous_date_time.ToString("ddMMyy"))
-                If SNS_compare_date_time_result = TDateCompareResult.EqualsValue Then
+                next_day_compare_result = CompareDateDay(current_date_time_string, previous_date_time.ToString("ddMMyy"))
+                If next_day_compare_result = TDateCompareResult.EqualsValue Then
                     dbl_HoursBetweenTransactions = HoursBetween(Date.ParseExact(current_date_time_string, "ddMMyyHHmmss", Nothing), Date.ParseExact(WorkersTransactionsArray(transaction_worker_index).last_entry_exit_date_time, "ddMMyyHHmmss", Nothing))
                     ' Night shift rule. An entry at 22:00 followed by a scan at 06:00 the next day
                     ' is 8 hours apart and gives E. A scan at 11:00 is 13 hours apart and starts a
@@ -160,23 +160,23 @@ do_not_get_server_time:
         ' The record keeps only HHmm; seconds are kept only in the worker's
         ' last_entry_exit_date_time.
         current_time_string = D_current_time.Hour.ToString("d2") & D_current_time.Minute.ToString("d2")
-        str_day = ""
-        worker_last_file_name = card_number.ToString
-        ' str_day is passed in empty and is the text appended to the file below.
-        PrepareWorkingFileLine(worker_last_file_name, current_date_string, current_time_string, ret_transaction_status, "0"c, 0, str_day)
+        working_file_line = ""
+        card_number_str = card_number.ToString
+        ' working_file_line is passed in empty and is the text appended to the file below.
+        PrepareWorkingFileLine(card_number_str, current_date_string, current_time_string, ret_transaction_status, "0"c, 0, working_file_line)
 
         b_file_exists = True
         ' Starts from the working file name held in WorkingFilesStructure; GetWorkerFileName then
         ' receives it with the scan time.
-        updated_file_record = ArrayToString(WorkingFilesStructure.FileNameWorkingFile, WorkingFilesStructure.FileNameWorkingFileLen)
+        working_file_name = ArrayToString(WorkingFilesStructure.FileNameWorkingFile, WorkingFilesStructure.FileNameWorkingFileLen)
 
-        GetWorkerFileName(D_current_time, updated_file_record)
-        FoundIt = -1
-        ' FoundIt starts at -1 before OpenMonthlyOrCreateWorkingFile.
-        OpenMonthlyOrCreateWorkingFile(FoundIt)
+        GetWorkerFileName(D_current_time, working_file_name)
+        working_file_size = -1
+        ' working_file_size starts at -1 before OpenMonthlyOrCreateWorkingFile.
+        OpenMonthlyOrCreateWorkingFile(working_file_size)
         ' Appends because the last argument is True; WriteAllText creates the file if it does not
         ' exist.
-        My.Computer.FileSystem.WriteAllText(updated_file_record, str_day, True)
+        My.Computer.FileSystem.WriteAllText(working_file_name, working_file_line, True)
 
         'write status and last date to worker record
         If ret_transaction_status = "B" Then
