@@ -215,7 +215,7 @@ Partial Public Module ModuleFiles
             Tarifim_of_shaot_nosafot_yom_vav.Initialize()
             ReDim Tarifim_of_shaot_nosafot_shabat(3)
             Tarifim_of_shaot_nosafot_shabat.Initialize()
-            ReDim Reserved(1)
+            ReDim Reserved(HESKEM_AVODA_RESERVED)
             Reserved.Initialize()
         End Sub
 	End Structure
@@ -451,7 +451,7 @@ Partial Public Module ModuleFiles
             hashlamat_shaot_erev_hag_ad.Initialize()
             ReDim hashlamat_shaot_erev_hag_result(2)
             hashlamat_shaot_erev_hag_result.Initialize()
-            ReDim Reserved(18)
+            ReDim Reserved(HESKEM_AVODA2_RESERVED)
             Reserved.Initialize()
         End Sub
 	End Structure

@@ -855,7 +855,7 @@ do_not_get_server_time:
             ReDim WorkerCardNumber3(5)
             WorkerCardNumber3.Initialize()
 
-            ReDim Reserved(1)
+            ReDim Reserved(WORKER_PARAMS_RESERVED)
             Reserved.Initialize()
         End Sub
 

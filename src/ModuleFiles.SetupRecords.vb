@@ -293,7 +293,7 @@ Partial Public Module ModuleFiles
 
 #Region "Performance Change Project #4 - Reserved from 26 bytes down to 443 bytes, from 195 available at offset 770"
             ' Upper bound 442 gives 443 bytes, indices 0 to 442.
-            ReDim Reserved(443 - 1)
+            ReDim Reserved(HESKEM_AVODA3_RESERVED)
             Reserved.Initialize()
 #End Region
         End Sub
@@ -338,7 +338,7 @@ Partial Public Module ModuleFiles
             tafkid.Initialize()
             ReDim mahlaka(15 - 1)
             mahlaka.Initialize()
-            ReDim Reserved(2 - 1)
+            ReDim Reserved(WORKER_PARAMS_2_RESERVED)
             Reserved.Initialize()
 
         End Sub
@@ -394,7 +394,7 @@ Partial Public Module ModuleFiles
             sug_file_to_transmit.Initialize()
             ReDim sug_sharat_doar_smtp(5 - 1)
             sug_sharat_doar_smtp.Initialize()
-            ReDim reserved(207 - 1)
+            ReDim reserved(RESERVED_HAGDAROT_EMAIL)
             reserved.Initialize()
         End Sub
     End Structure
@@ -416,7 +416,7 @@ Partial Public Module ModuleFiles
         Public Sub Initialize()
             ReDim email(41 - 1)
             email.Initialize()
-            ReDim Reserved(8 - 1)
+            ReDim Reserved(RESERVED_WORKER_PARAMS_3)
             Reserved.Initialize()
 
         End Sub
@@ -432,7 +432,7 @@ Partial Public Module ModuleFiles
         Public Sub Initialize()
             ReDim ereh_sinun(9 - 1)
             ereh_sinun.Initialize()
-            ReDim Reserved(12 - 1)
+            ReDim Reserved(RESERVED_WORKER_PARAMS_4)
             Reserved.Initialize()
         End Sub
     End Structure
@@ -452,10 +452,7 @@ Partial Public Module ModuleFiles
         Dim rehiv_sahar_nesiot As Byte
         Public reserved() As Byte
         Public Sub Initialize()
-            ' The size comes from the module constant RESERVED_WORKER_PARAMS_4. TInitRecord uses
-            ' the same constant to size its per-company arrays, so changing it resizes all of them
-            ' together.
-            ReDim reserved(RESERVED_WORKER_PARAMS_4 - 1)
+            ReDim reserved(RESERVED_SAHAR_HEVROT)
             reserved.Initialize()
 
         End Sub
@@ -479,7 +476,7 @@ Partial Public Module ModuleFiles
             ReDim color_sinun(5 - 1, 12 - 1)
             color_sinun.Initialize()
 
-            ReDim reserved(201 - 1)
+            ReDim reserved(MAX_RESERVED_SIMUN_TSVAIM)
             reserved.Initialize()
         End Sub
     End Structure
@@ -583,13 +580,13 @@ Partial Public Module ModuleFiles
             program_pay_path.Initialize()
             ' The doubled parentheses do not change anything: the upper bound is 23, giving 24
             ' entries.
-            ReDim ReportTable1((24 - 1))
+            ReDim ReportTable1(REPORT_TABLE_ITEMS_NUMBER1)
             ReportTable1.Initialize()
-            ReDim ReportTable2((24 - 1))
+            ReDim ReportTable2(REPORT_TABLE_ITEMS_NUMBER2)
             ReportTable2.Initialize()
             ReDim report_rehiv_sahar_le_tohnat_sahar(135 - 1)
             report_rehiv_sahar_le_tohnat_sahar.Initialize()
-            ReDim Reserved(867 - 1)
+            ReDim Reserved(SETUP_REC_RESERVED)
             Reserved.Initialize()
         End Sub
     End Structure
@@ -597,7 +594,7 @@ Partial Public Module ModuleFiles
 #Region "Performance Change Project #5 - Change Variables length"
     ''' <summary>
     ''' Root record that nests the other records. It holds per-worker arrays (Workers_params and
-    ''' Worker_params_2 to 4), per-company arrays sized by RESERVED_WORKER_PARAMS_4, and the nested
+    ''' Worker_params_2 to 4), per-company arrays sized by MAX_HEVROT, and the nested
     ''' SetupRecord, HagdarotEMail and Simun_tsvaim. Because it is a Structure, assigning it copies
     ''' only the array references, so two copies share and change the same buffers.
     ''' </summary>
@@ -628,7 +625,7 @@ Partial Public Module ModuleFiles
         Dim b_haluka_lefi_hevrot As Byte
         ''' <summary>
         ''' A two-dimensional byte grid of 22 rows by one column per company slot, with the column
-        ''' count taken from RESERVED_WORKER_PARAMS_4.
+        ''' count taken from MAX_HEVROT.
         ''' </summary>
         Public ShemotOfHevrot(,) As Byte
         Dim last_choosed_hevra As Byte
@@ -678,35 +675,34 @@ Partial Public Module ModuleFiles
             ' Use_passwords(2) gives 3.
             ReDim SetupFileVersion(5)
 
-            ReDim Workers_params(200)
+            ReDim Workers_params(WORKERS_QUANTITY)
             Dim cnt As Integer
             ' The loop calls each element's own Initialize Sub, which neither ReDim nor
             ' Array.Initialize does. This is what allocates the worker buffers inside these
             ' elements.
-            For cnt = 0 To 199
+            For cnt = 0 To WORKERS_QUANTITY - 1
                 Workers_params(cnt).Initialize()
             Next
 
             ReDim Use_passwords(2)
 
-            ReDim Available_contracts_rec1_1_10(RESERVED_WORKER_PARAMS_4 - 1)
-            ' Only indices 0 to 9 get their own Initialize. The array length itself follows
-            ' RESERVED_WORKER_PARAMS_4.
-            For cnt = 0 To 9
+            ReDim Available_contracts_rec1_1_10(OLD_HESKEMEI_AVODA_QUANTITY)
+            ' Only indices 0 to 9 get their own Initialize.
+            For cnt = 0 To OLD_HESKEMEI_AVODA_QUANTITY - 1
                 Available_contracts_rec1_1_10(cnt).Initialize()
             Next
             ReDim Firma_name(51 - 1)
             ReDim Postfix_spec_worker(51 - 1)
             ReDim Postfix_spec_day(51 - 1)
-            ReDim ShemotOfHevrot(22 - 1, RESERVED_WORKER_PARAMS_4 - 1)
+            ReDim ShemotOfHevrot(22 - 1, MAX_HEVROT)
             ShemotOfHevrot.Initialize()
 
-            ReDim Available_contracts_2_rec1_1_10(RESERVED_WORKER_PARAMS_4 - 1)
+            ReDim Available_contracts_2_rec1_1_10(OLD_HESKEMEI_AVODA_QUANTITY)
             ' Unlike the loops above, this leaves each THeskem_Avoda_2 element at the zeroed
             ' default from ReDim.
             Available_contracts_2_rec1_1_10.Initialize()
 
-            ReDim code_lakoah(RESERVED_WORKER_PARAMS_4 - 1)
+            ReDim code_lakoah(11 - 1)
             code_lakoah.Initialize()
 
             ReDim sof_ahraiut(9 - 1)
@@ -718,23 +714,23 @@ Partial Public Module ModuleFiles
             ReDim email_rishum_telefoni(31 - 1)
             email_rishum_telefoni.Initialize()
 
-            ReDim Available_contracts_3_rec1_1_10(RESERVED_WORKER_PARAMS_4 - 1)
+            ReDim Available_contracts_3_rec1_1_10(OLD_HESKEMEI_AVODA_QUANTITY)
             Available_contracts_3_rec1_1_10.Initialize()
             ' Worker_params_2, 3 and 4 use upper bound 200, like Workers_params. Array.Initialize
             ' leaves their element buffers unallocated.
-            ReDim Worker_params_2(200)
+            ReDim Worker_params_2(WORKERS_QUANTITY)
             Worker_params_2.Initialize()
-            ReDim Worker_params_3(200)
+            ReDim Worker_params_3(WORKERS_QUANTITY)
             Worker_params_3.Initialize()
-            ReDim Worker_params_4(200)
+            ReDim Worker_params_4(WORKERS_QUANTITY)
             Worker_params_4.Initialize()
-            ReDim sahar_hevrot(RESERVED_WORKER_PARAMS_4 - 1)
+            ReDim sahar_hevrot(MAX_HEVROT)
             sahar_hevrot.Initialize()
-            ReDim colors_of_hevrot(5 - 1, RESERVED_WORKER_PARAMS_4 - 1)
+            ReDim colors_of_hevrot(5 - 1, MAX_HEVROT)
             colors_of_hevrot.Initialize()
 
             ' 13128 bytes of trailing padding, the largest single buffer in the module.
-            ReDim ReservedPC(13128 - 1)
+            ReDim ReservedPC(INIT_REC_RESERVED)
             ReservedPC.Initialize()
         End Sub
     End Structure
@@ -820,7 +816,7 @@ Partial Public Module ModuleFiles
             Phone4.Initialize()
             ReDim Code_zihuj(13 - 1)
             Code_zihuj.Initialize()
-            ReDim Reserved_TIVRRec(24 - 1)
+            ReDim Reserved_TIVRRec(MAX_Reserved_TIVRRec)
             Reserved_TIVRRec.Initialize()
 
         End Sub
@@ -854,12 +850,12 @@ Partial Public Module ModuleFiles
 
         Public reserved() As Byte
         Public Sub Initialize()
-            ReDim ExtraDivuahTbl(51 - 1)
+            ReDim ExtraDivuahTbl(MAX_EXTRA_DIVUAHS)
             ExtraDivuahTbl.Initialize()
 
 
             ' 1013 reserved bytes pad the rest of the record.
-            ReDim reserved(1013 - 1)
+            ReDim reserved(MAX_RESERVED_HESKEM_AVODA_4)
             reserved.Initialize()
         End Sub
     End Structure
@@ -887,7 +883,7 @@ Partial Public Module ModuleFiles
         Public Reserved() As Byte
         Public Sub Initialize()
             ' 9 reserved bytes, indices 0 to 8.
-            ReDim Reserved(9 - 1)
+            ReDim Reserved(MAX_Reserved_TWorkerTikunShaotExtra)
             Reserved.Initialize()
 
         End Sub
@@ -907,7 +903,7 @@ Partial Public Module ModuleFiles
 
 #Region "Decrease the reserved bytes to reserve bytes at offset 770"
             ' Shrinking or growing this padding changes the record's total size.
-            ReDim Reserved_WorkerExtraRec5(17 - 1)
+            ReDim Reserved_WorkerExtraRec5(MAX_Reserved_WorkerExtraRec5)
             Reserved_WorkerExtraRec5.Initialize()
 #End Region
         End Sub
