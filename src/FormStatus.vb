@@ -75,10 +75,10 @@ Public Class FormStatus
       Dim iWorkerIndex As Integer
       Dim tmpStr As String
       Dim str2 As String
-      Dim mon As Integer
       Dim year As Integer
-
       Dim day As Integer
+
+      Dim month As Integer
       Dim myDateTime As DateTime
 
       WriteToLogFile1("start StatusDlg:FillStatusForm")
@@ -180,16 +180,16 @@ Public Class FormStatus
          AxMSFlexGrid1.TextMatrix(iWorkerIndex + 1, COL_FILE_INDEX) = tmpStr
 
          '' get last time
-         mon = Val("20" & Mid(WorkersTransactionsArray(iWorkerIndex).last_entry_exit_date_time, 5, 2))
+         year = Val("20" & Mid(WorkersTransactionsArray(iWorkerIndex).last_entry_exit_date_time, 5, 2))
          ' Val returns 0 for empty or non-numeric text, so a missing date string yields zeros
          ' here.
-         day = Val(Mid(WorkersTransactionsArray(iWorkerIndex).last_entry_exit_date_time, 3, 2))
-         year = Val(Mid(WorkersTransactionsArray(iWorkerIndex).last_entry_exit_date_time, 1, 2))
+         month = Val(Mid(WorkersTransactionsArray(iWorkerIndex).last_entry_exit_date_time, 3, 2))
+         day = Val(Mid(WorkersTransactionsArray(iWorkerIndex).last_entry_exit_date_time, 1, 2))
          ' Zero or negative parts are raised to 1 before the DateTime constructor is called.
+         If month <= 0 Then month = 1
          If day <= 0 Then day = 1
-         If year <= 0 Then year = 1
 
-         myDateTime = New DateTime(mon, day, year)
+         myDateTime = New DateTime(year, month, day)
 
          ' The shown time comes straight from the raw string, split into six 2-character groups
          ' joined with "/", " " and ":". For example, "150324081530" becomes "15/03/24 08:15:30".

@@ -656,7 +656,7 @@ Partial Public Module ModuleFiles
 
         Dim index_i, j As Integer
 
-        Dim buf_local(500) As Byte
+        Dim buf_local(HMFV_MAX_TEMPLATE_SIZE) As Byte
 
         Dim i_card_founded As Boolean
         Dim start_index As Integer
