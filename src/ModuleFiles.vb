@@ -384,7 +384,7 @@ Partial Public Module ModuleFiles
     ''' Appends one line to finger_log.txt in the current directory and returns False only if the
     ''' write throws.
     ''' </summary>
-    Function WriteToLogFile1(ByRef buf_read_from_finger_cmd_line1 As String) As Boolean
+    Function WriteToLogFile1(ByRef log_message As String) As Boolean
         ' Logging is off unless b_param_l is set, and in that case the call returns True without
         ' touching the file.
         If b_param_l = False Then Return True
@@ -393,7 +393,7 @@ Partial Public Module ModuleFiles
 
         ' Each entry is the message, a space, the current time and a carriage return, with no
         ' date, so entries from different days look alike.
-        s = buf_read_from_finger_cmd_line1 & " " & TimeString & vbCr
+        s = log_message & " " & TimeString & vbCr
         tot = s.Length
         Dim b1 As Boolean
         b1 = My.Computer.FileSystem.FileExists("finger_log.txt")
@@ -616,8 +616,7 @@ Partial Public Module ModuleFiles
         If My.Computer.FileSystem.FileExists(file_name) Then
             IsLocalIniExists = True
         Else
-            ' Nothing assigned to a Boolean is False, so a missing file gives False.
-            IsLocalIniExists = Nothing
+            IsLocalIniExists = False
         End If 'END if file exists
     End Function
 
